@@ -42,7 +42,7 @@ Public Class AccountingCrmTests
 
     <Fact> Public Sub StringConexionRefusedByLicenseService()
         Dim ex = Assert.Throws(Of Exception)(Function() New CLS_ContabilidadElectronicaSINFbal().GetStringConexionGuardata(-1))
-        Assert.Contains("CLS_LicenseServiceProxy.LicenseServiceActive", ex.Message)
+        Assert.Matches("CLS_LicenseServiceProxy.LicenseServiceActive: .*403", ex.Message)
     End Sub
 
     <Fact> Public Sub IdsXMLsAgrupados()

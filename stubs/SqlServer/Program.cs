@@ -74,7 +74,7 @@ class Db
         lock (Lock)
         {
             bool fresh = !File.Exists(path);
-            var c = new SqliteConnection($"Data Source={path};Default Timeout=10");
+            var c = new SqliteConnection($"Data Source={path};Default Timeout=30");
             c.Open();
             c.CreateCollation("NOCASE", (a, b) => string.Compare(a, b, CultureInfo.InvariantCulture, CompareOptions.IgnoreCase));
             c.CreateFunction("like", (string p, string v) => p == null || v == null ? null : (bool?)Regex.IsMatch(v, "^" + Regex.Escape(p).Replace("%", ".*").Replace("_", ".") + "$", I | RegexOptions.Singleline));
@@ -570,7 +570,7 @@ class Session(TcpClient client)
         {
             if (kind == 5)
             {
-                if (tx == 0) Db.Run(db, "BEGIN");
+                if (tx == 0) Db.Run(db, "BEGIN IMMEDIATE");
                 tx = DateTime.Now.Ticks;
                 w.U8(0xE3); w.U16(11); w.U8(8); w.U8(8); w.Bytes(BitConverter.GetBytes(tx)); w.U8(0);
             }

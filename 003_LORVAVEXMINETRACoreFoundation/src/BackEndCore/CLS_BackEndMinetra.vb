@@ -1,5 +1,4 @@
 Imports LORVAVEX.PROCNASA.DataAccess
-Imports LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer
 Namespace Global.LORVAVEX.MINETRA.BackEndCore
     ''' <summary>
     ''' Books del back end MINETRA destino, leídos y escritos en su base de datos (ConnectionString).

@@ -1,4 +1,4 @@
-Namespace eBOOK.EntityObjects.DefaultBooks
+Namespace eBook.EntityObjects.DefaultBooks
     ''' <summary>
     ''' Una empresa (cliente o proveedor): Id es NUM_DOC y cada otra propiedad es un campo del template; los valores de un objeto nuevo son los que FindBy toma como "sin filtro".
     ''' </summary>
