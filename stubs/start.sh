@@ -1,5 +1,6 @@
 #!/bin/bash
-# Starts the stand-ins (built beforehand) in the background: the SQL Server stand-in on 127.0.0.1:14330.
+# Starts the stand-ins (built beforehand) in the background: the SQL Server stand-in on 127.0.0.1:14330 and
+# stubs/Services (CFDI web service 5091, licence service 5092).
 cd "$(dirname "$0")/.."
 mkdir -p /tmp/minetra
 up() { (exec 3<>/dev/tcp/127.0.0.1/$1) 2>/dev/null; }
@@ -11,4 +12,11 @@ if ! up 14330; then
   echo $! > /tmp/minetra/sqlserver.pid
   for i in $(seq 60); do up 14330 && break; sleep 0.5; done
   up 14330 || { echo "SqlServer stand-in did not answer on 14330 (see /tmp/minetra/sqlserver.log)" >&2; exit 1; }
+fi
+if ! up 5092; then
+  dll=$(ls -t stubs/Services/bin/*/net10.0/Services.dll | head -1)
+  nohup dotnet "$dll" > /tmp/minetra/services.log 2>&1 &
+  echo $! > /tmp/minetra/services.pid
+  for i in $(seq 60); do up 5092 && break; sleep 0.5; done
+  up 5092 || { echo "stubs/Services did not answer (see /tmp/minetra/services.log)" >&2; exit 1; }
 fi

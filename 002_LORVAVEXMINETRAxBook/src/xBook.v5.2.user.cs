@@ -4,28 +4,25 @@ using System.Linq;
 using System.Data;
 using System.IO;
 using System.Text.RegularExpressions;
-using System.ServiceModel;
 using System.Threading.Tasks;
 using Microsoft.VisualBasic;
+using System.Collections;
+using System.Data.SqlClient;
+using System.Xml.Linq;
 
 using LORVAVEX.MINETRA.BackEndCore.EntityObjects;
 using LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer;
 using LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.DefaultBooks;
 using LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects.DefaultBooks;
 
-using LORVAVEX.MINETRA.CoreFoundation.eBOOK.CLS_Enum;
-using LORVAVEX.MINETRA.CoreFoundation.eBOOK.BusinessLayer;
 using LORVAVEX.MINETRA.CoreFoundation.eBOOK.BusinessLayer.DefaultBooks;
-using LORVAVEX.MINETRA.CoreFoundation.eBOOK.EntityObjects;
 using LORVAVEX.MINETRA.CoreFoundation.eBOOK.EntityObjects.DefaultBooks;
-using LORVAVEX.MINETRA.CoreFoundation.eFramework.ExtensionsFunctions;
-using LORVAVEX.MINETRA.CoreFoundation.eFramework.CommonOperations;
-using LORVAVEX.MINETRA.CoreFoundation.eBook.Framework;
-using LORVAVEX.MINETRA.CoreFoundation.eBook.Framework.eMail;
+using LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer.DefaultBooks;
+using LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer;
+using LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.DataAccess.SQL;
+using LORVAVEX.MINETRA.WinForms.eBook;
 
 using LORVAVEX.MINETRA.BackEnd;
-using LORVAVEXHelper;
-using BackEndExtended;
  
 
 namespace LORVAVEX.MINETRA.xBook
@@ -234,10 +231,10 @@ namespace LORVAVEX.MINETRA.xBook
                     bool v = !string.IsNullOrEmpty(obj.sello);
                     if (v)
                     {
-                        string validacionServicioEncontrado = string.Format("{0}", obj.status);
-                        // validacion is set to string.Empty and never assigned, so this test is
-                        // always true and any response with a seal is turned into "error"; the
-                        // file write below then depends on that.
+                        string validacionServicioEncontrado = validacion = string.Format("{0}", obj.status);
+                        // validacion takes the status, so a seal whose status is empty, still
+                        // running, pending or false is "error"; otherwise the XML is kept unless
+                        // the CFDI was deleted.
                         if (validacion == string.Empty || validacion.Contains("En Curso") || validacion.Contains("Pendiente de ejecutar") || validacion.Contains("False"))
                         {
                             jsonResponse = "error";
@@ -280,7 +277,7 @@ namespace LORVAVEX.MINETRA.xBook
 
                 // On "error" or an empty response, nothing is written and the files from any
                 // earlier fetch are removed, so no stale XML stays beside the document.
-                if (!(string.IsNullOrEmpty(jsonResponse) || string.IsNullOrWhiteSpace(jsonResponse)))
+                if (!(string.IsNullOrEmpty(jsonResponse) || string.IsNullOrWhiteSpace(jsonResponse) || jsonResponse == "error"))
                 {
                     var file = System.IO.Path.Combine(strRuta, strArchivo);
                     var response = jsonResponse;
@@ -416,6 +413,827 @@ namespace LORVAVEX.MINETRA.xBook
                 // and the caller is not told.
                 MessageBox.Show(ex.Message);
             }
+        }
+
+        /// <summary>
+        /// Book globales. Función de prueba: muestra que se llegó a la extensión.
+        /// </summary>
+        private static bool General_FuncionPrueba1()
+        {
+            MessageBox.Show("Función de prueba 1");
+            return true;
+        }
+
+        /// <summary>
+        /// Field globales. Función de prueba de un campo: muestra su nombre y el texto de su editor.
+        /// </summary>
+        private static bool General_FuncionPrueba2(dynamic sender)
+        {
+            try
+            {
+                MessageBox.Show(String.Format("Campo: {0}\nTexto: {1}", sender.Field.FieldName, sender.Editor.Text));
+                return true;
+            }
+            catch (Exception ex)
+            {
+                MessageBox.Show(String.Format("General_FuncionPrueba2: {0}", ex.Message));
+                return false;
+            }
+        }
+
+        /// <summary>
+        /// Book eventos. Escribe las horas entre el inicio y el fin del evento. Parámetros: inicio;fin;duración.
+        /// </summary>
+        private static bool DuracionEvento(dynamic Book, dynamic sender)
+        {
+            try
+            {
+                string[] p = Parametros(sender);
+                double? horas = Horas(Book, p[0], p[1]);
+                if (horas == null)
+                    return false;
+                Escribe(Book, p[2], horas.Value.ToString("0.##"));
+                return true;
+            }
+            catch (Exception ex)
+            {
+                MessageBox.Show(String.Format("DuracionEvento: {0}", ex.Message));
+                return false;
+            }
+        }
+
+        /// <summary>
+        /// Book eventos. Renta del salón: su precio en el catálogo de productos por las horas. Parámetros: salón;horas;importe.
+        /// </summary>
+        private static bool RentaSalon(dynamic Book, dynamic sender)
+        {
+            try
+            {
+                string[] p = Parametros(sender);
+                string clave = Valor(Book, p[0]);
+                CLS_ProductInfo salon = new CLS_ProductDAO().GetEntityObject(clave);
+                if (salon == null)
+                {
+                    MessageBox.Show(String.Format("El salón {0} no está en el catálogo de productos.", clave));
+                    return false;
+                }
+                Escribe(Book, p[2], (salon.Price * Numero(Book, p[1])).ToString("0.00"));
+                return true;
+            }
+            catch (Exception ex)
+            {
+                MessageBox.Show(String.Format("RentaSalon: {0}", ex.Message));
+                return false;
+            }
+        }
+
+        /// <summary>
+        /// Book eventos. Precio del evento: horas entre el inicio y el fin por el precio por hora. Parámetros: inicio;fin;precio por hora;importe.
+        /// </summary>
+        private static bool EventoDuracPrecio(dynamic Book, dynamic sender)
+        {
+            try
+            {
+                string[] p = Parametros(sender);
+                double? horas = Horas(Book, p[0], p[1]);
+                if (horas == null)
+                    return false;
+                Escribe(Book, p[3], ((decimal)horas.Value * Numero(Book, p[2])).ToString("0.00"));
+                return true;
+            }
+            catch (Exception ex)
+            {
+                MessageBox.Show(String.Format("EventoDuracPrecio: {0}", ex.Message));
+                return false;
+            }
+        }
+
+        /// <summary>
+        /// Book eventos Tecm. Precio del evento, como EventoDuracPrecio.
+        /// </summary>
+        private static bool TecmEventoDuracPrecio(dynamic Book, dynamic sender)
+        {
+            return EventoDuracPrecio(Book, sender);
+        }
+
+        /// <summary>
+        /// Book eventos CamBanq. Precio del evento, como EventoDuracPrecio.
+        /// </summary>
+        private static bool CamBanqEventoDuracPrecio(dynamic Book, dynamic sender)
+        {
+            return EventoDuracPrecio(Book, sender);
+        }
+
+        /// <summary>
+        /// Book eventos VillBanq. Precio del evento, como EventoDuracPrecio.
+        /// </summary>
+        private static bool VillBanqEventoDuracPrecio(dynamic Book, dynamic sender)
+        {
+            return EventoDuracPrecio(Book, sender);
+        }
+
+        /// <summary>
+        /// Field globales. Convierte a mayúsculas el texto del editor del campo.
+        /// </summary>
+        private static bool ConvierteAMayusculas(dynamic sender)
+        {
+            try
+            {
+                sender.Editor.Text = sender.Editor.Text.ToUpper();
+                return true;
+            }
+            catch (Exception ex)
+            {
+                MessageBox.Show(String.Format("ConvierteAMayusculas: {0}", ex.Message));
+                return false;
+            }
+        }
+
+        /// <summary>
+        /// Book globales. Escribe en el último campo la suma de los demás. Parámetros: importes…;total.
+        /// </summary>
+        private static bool Totales(dynamic Book, dynamic sender)
+        {
+            try
+            {
+                string[] p = Parametros(sender);
+                decimal total = 0;
+                for (int i = 0; i < p.Length - 1; i++)
+                    total += Numero(Book, p[i]);
+                Escribe(Book, p[p.Length - 1], total.ToString("0.00"));
+                return true;
+            }
+            catch (Exception ex)
+            {
+                MessageBox.Show(String.Format("Totales: {0}", ex.Message));
+                return false;
+            }
+        }
+
+        /// <summary>
+        /// Book ventas Aldevia. Detiene el documento marcado para no facturarse (1, S o true). Parámetros: marca.
+        /// </summary>
+        private static bool Aldevia_NoFacturar(dynamic Book, dynamic sender)
+        {
+            try
+            {
+                string marca = Valor(Book, Parametros(sender)[0]).ToUpper();
+                if (marca == "1" || marca == "S" || marca == "TRUE")
+                {
+                    MessageBox.Show("El documento está marcado para no facturarse.");
+                    return false;
+                }
+                return true;
+            }
+            catch (Exception ex)
+            {
+                MessageBox.Show(String.Format("Aldevia_NoFacturar: {0}", ex.Message));
+                return false;
+            }
+        }
+
+        /// <summary>
+        /// Book ZenreVik. Revisa que los campos obligatorios tengan valor. Parámetros: campos obligatorios….
+        /// </summary>
+        private static bool ZenreVik(dynamic Book, dynamic sender)
+        {
+            try
+            {
+                foreach (string campo in Parametros(sender))
+                {
+                    if (Valor(Book, campo) == "")
+                    {
+                        MessageBox.Show(String.Format("El campo {0} es obligatorio.", campo));
+                        return false;
+                    }
+                }
+                return true;
+            }
+            catch (Exception ex)
+            {
+                MessageBox.Show(String.Format("ZenreVik: {0}", ex.Message));
+                return false;
+            }
+        }
+
+        /// <summary>
+        /// Book facturas. Escribe el total como en la factura: en letras, PESOS y centavos NN/100 M.N. Parámetros: total;letras.
+        /// </summary>
+        private static bool TotalAPagarALetra(dynamic Book, dynamic sender)
+        {
+            try
+            {
+                string[] p = Parametros(sender);
+                decimal total = Math.Round(Numero(Book, p[0]), 2, MidpointRounding.AwayFromZero);
+                long pesos = (long)Math.Truncate(total);
+                string letras = Un(Letras(pesos));
+                Escribe(Book, p[1], String.Format("{0} {1}{2} {3:00}/100 M.N.", letras, letras.EndsWith("MILLON") || letras.EndsWith("MILLONES") ? "DE " : "", pesos == 1 ? "PESO" : "PESOS", (total - pesos) * 100));
+                return true;
+            }
+            catch (Exception ex)
+            {
+                MessageBox.Show(String.Format("TotalAPagarALetra: {0}", ex.Message));
+                return false;
+            }
+        }
+
+        /// <summary>
+        /// Book globales. Escribe en letras (mayúsculas) la parte entera del número. Parámetros: número;letras.
+        /// </summary>
+        private static bool NumeroALetra(dynamic Book, dynamic sender)
+        {
+            try
+            {
+                string[] p = Parametros(sender);
+                Escribe(Book, p[1], Letras((long)Math.Truncate(Numero(Book, p[0]))));
+                return true;
+            }
+            catch (Exception ex)
+            {
+                MessageBox.Show(String.Format("NumeroALetra: {0}", ex.Message));
+                return false;
+            }
+        }
+
+        /// <summary>
+        /// Book ventas NorvoVia. Copia Pais y Estado de la prefactura en los mismos campos. Parámetros: book de prefacturas;campo del folio.
+        /// </summary>
+        private static bool ObtenPaisEstadoDePrefactura(dynamic Book, dynamic sender)
+        {
+            try
+            {
+                string[] p = Parametros(sender);
+                DataRow prefactura = Renglon(Book, p[0], p[1]);
+                if (prefactura == null)
+                    return false;
+                Copia(Book, prefactura, "Pais", "Estado");
+                return true;
+            }
+            catch (Exception ex)
+            {
+                MessageBox.Show(String.Format("ObtenPaisEstadoDePrefactura: {0}", ex.Message));
+                return false;
+            }
+        }
+
+        /// <summary>
+        /// Book SINF. Escribe, separadas por comas, las claves de las cuentas contables bajo la cuenta. Parámetros: cuenta;destino.
+        /// </summary>
+        private static bool ObtenerCuentasReferenciadas(dynamic Book, dynamic sender)
+        {
+            try
+            {
+                string[] p = Parametros(sender);
+                string cuenta = Valor(Book, p[0]);
+                Escribe(Book, p[1], cuenta == "" ? "" : Lista(new CLS_CuentaContableBAL().GetCuentasContablesExt("CveCtaMayor", cuenta), "CveCtaContable"));
+                return true;
+            }
+            catch (Exception ex)
+            {
+                MessageBox.Show(String.Format("ObtenerCuentasReferenciadas: {0}", ex.Message));
+                return false;
+            }
+        }
+
+        /// <summary>
+        /// Book proyectos. Escribe la descripción de la orden de proyecto. Parámetros: book de órdenes;campo del folio;descripción.
+        /// </summary>
+        private static bool GetProjectOrderDescription(dynamic Book, dynamic sender)
+        {
+            try
+            {
+                string[] p = Parametros(sender);
+                DataRow orden = Renglon(Book, p[0], p[1]);
+                if (orden == null)
+                    return false;
+                Escribe(Book, p[2], orden["Descripcion"].ToString().Trim());
+                return true;
+            }
+            catch (Exception ex)
+            {
+                MessageBox.Show(String.Format("GetProjectOrderDescription: {0}", ex.Message));
+                return false;
+            }
+        }
+
+        /// <summary>
+        /// Book cxc. Escribe los folios de las facturas vivas del cliente; avisa cuando no tiene. Parámetros: book de facturas;campo del cliente;destino.
+        /// </summary>
+        private static bool cxcObtenerFacturasDelCliente(dynamic Book, dynamic sender)
+        {
+            try
+            {
+                string[] p = Parametros(sender);
+                string cliente = Valor(Book, p[1]);
+                DataTable facturas = new BackEndGeneric(FwGlobals.g_objAppManager).GetCatalogData(p[0], p[1] + " = @Cliente", new SqlParameter("@Cliente", cliente));
+                if (facturas.Rows.Count == 0)
+                    MessageBox.Show(String.Format("El cliente {0} no tiene facturas.", cliente));
+                Escribe(Book, p[2], Lista(facturas, "NUM_DOC"));
+                return true;
+            }
+            catch (Exception ex)
+            {
+                MessageBox.Show(String.Format("cxcObtenerFacturasDelCliente: {0}", ex.Message));
+                return false;
+            }
+        }
+
+        /// <summary>
+        /// Book matrículas MINETRA. Con el campo vacío, escribe la matrícula siguiente a la última asignada en el book. Parámetros: book;campo.
+        /// </summary>
+        private static bool MinetraMatricula(dynamic Book, dynamic sender)
+        {
+            try
+            {
+                string[] p = Parametros(sender);
+                if (Valor(Book, p[1]) != "")
+                    return true;
+                object ultima = SQLFunctions.GetLastAssignedKey(Functions.GetHeaderTableName(p[0], Mod_Global.gConfig.SystemConnectionString), p[1], "num_doc > 0", Mod_Global.gConfig.SystemConnectionString);
+                if (ultima == null)
+                {
+                    MessageBox.Show(String.Format("No pude leer la última matrícula del book {0}.", p[0]));
+                    return false;
+                }
+                Escribe(Book, p[1], (ultima == DBNull.Value ? 1 : Convert.ToInt64(ultima) + 1).ToString());
+                return true;
+            }
+            catch (Exception ex)
+            {
+                MessageBox.Show(String.Format("MinetraMatricula: {0}", ex.Message));
+                return false;
+            }
+        }
+
+        /// <summary>
+        /// Book inventarios, entrada por traspaso. El traspaso que nombra debe existir y estar vivo. Parámetros: book de traspasos;campo del folio.
+        /// </summary>
+        private static bool Inventarios_ValidaEntradaTraspaso(dynamic Book, dynamic sender)
+        {
+            try
+            {
+                string[] p = Parametros(sender);
+                return Renglon(Book, p[0], p[1]) != null;
+            }
+            catch (Exception ex)
+            {
+                MessageBox.Show(String.Format("Inventarios_ValidaEntradaTraspaso: {0}", ex.Message));
+                return false;
+            }
+        }
+
+        /// <summary>
+        /// Book SINF. Escribe la categoría de la cuenta contable. Parámetros: cuenta;categoría.
+        /// </summary>
+        private static bool SINF_CategoriaCuenta(dynamic Book, dynamic sender)
+        {
+            try
+            {
+                string[] p = Parametros(sender);
+                string cuenta = Valor(Book, p[0]);
+                CLS_CuentaContableInfo info = new CLS_CuentaContableBAL().GetCuentaInfo(cuenta);
+                if (info == null)
+                {
+                    MessageBox.Show(String.Format("La cuenta {0} no existe en el catálogo de cuentas.", cuenta));
+                    return false;
+                }
+                Escribe(Book, p[1], info.Categoria);
+                return true;
+            }
+            catch (Exception ex)
+            {
+                MessageBox.Show(String.Format("SINF_CategoriaCuenta: {0}", ex.Message));
+                return false;
+            }
+        }
+
+        /// <summary>
+        /// Book SINF. Escribe la segunda clave de búsqueda: los valores de los campos, sin espacios a los lados y en mayúsculas, unidos. Parámetros: campos…;clave.
+        /// </summary>
+        private static bool SINF_CveBusqueda2(dynamic Book, dynamic sender)
+        {
+            try
+            {
+                string[] p = Parametros(sender);
+                string clave = "";
+                for (int i = 0; i < p.Length - 1; i++)
+                    clave += Valor(Book, p[i]).ToUpper();
+                Escribe(Book, p[p.Length - 1], clave);
+                return true;
+            }
+            catch (Exception ex)
+            {
+                MessageBox.Show(String.Format("SINF_CveBusqueda2: {0}", ex.Message));
+                return false;
+            }
+        }
+
+        /// <summary>
+        /// Book SINF facturas. Muestra los pagos aplicados a la factura (fecha, importe) y su suma. Parámetros: book de pagos;campo del folio de la factura.
+        /// </summary>
+        private static bool SINF_MuestraPagosAfacturas(dynamic Book, dynamic sender)
+        {
+            try
+            {
+                string[] p = Parametros(sender);
+                string folio = Valor(Book, p[1]);
+                string texto = String.Format("Pagos aplicados a la factura {0}:", folio);
+                decimal suma = 0;
+                foreach (DataRow pago in new BackEndGeneric(FwGlobals.g_objAppManager).GetCatalogData(p[0], p[1] + " = @Folio", new SqlParameter("@Folio", folio)).Rows)
+                {
+                    texto += String.Format("\n{0:d}   {1:N2}", pago["Fecha"], pago["Importe"]);
+                    suma += Convert.ToDecimal(pago["Importe"]);
+                }
+                MessageBox.Show(texto + String.Format("\nTotal: {0:N2}", suma));
+                return true;
+            }
+            catch (Exception ex)
+            {
+                MessageBox.Show(String.Format("SINF_MuestraPagosAfacturas: {0}", ex.Message));
+                return false;
+            }
+        }
+
+        /// <summary>
+        /// Book clínica. Escribe el precio del producto en la lista 1-4. Parámetros: producto;lista;precio.
+        /// </summary>
+        private static bool Clinica_ListaDePrecio(dynamic Book, dynamic sender)
+        {
+            try
+            {
+                string[] p = Parametros(sender);
+                return PrecioDeLista(Book, Valor(Book, p[0]), Valor(Book, p[1]), p[2]);
+            }
+            catch (Exception ex)
+            {
+                MessageBox.Show(String.Format("Clinica_ListaDePrecio: {0}", ex.Message));
+                return false;
+            }
+        }
+
+        /// <summary>
+        /// Book clínica. Escribe el precio del producto en la lista de precios de la póliza del paciente. Parámetros: book de pólizas;campo de la póliza;producto;precio.
+        /// </summary>
+        private static bool Clinica_ListaDePrecio_Polizas(dynamic Book, dynamic sender)
+        {
+            try
+            {
+                string[] p = Parametros(sender);
+                DataRow poliza = Renglon(Book, p[0], p[1]);
+                return poliza != null && PrecioDeLista(Book, Valor(Book, p[2]), poliza["ListaDePrecio"].ToString(), p[3]);
+            }
+            catch (Exception ex)
+            {
+                MessageBox.Show(String.Format("Clinica_ListaDePrecio_Polizas: {0}", ex.Message));
+                return false;
+            }
+        }
+
+        /// <summary>
+        /// Book clínica. El dependiente debe estar registrado bajo el titular en el book de beneficiarios. Parámetros: book de beneficiarios;campo del titular;campo del dependiente.
+        /// </summary>
+        private static bool Clinica_DependienteBeneficiario(dynamic Book, dynamic sender)
+        {
+            try
+            {
+                string[] p = Parametros(sender);
+                string titular = Valor(Book, p[1]), dependiente = Valor(Book, p[2]);
+                if (new BackEndGeneric(FwGlobals.g_objAppManager).GetCatalogData(p[0], p[1] + " = @Titular and " + p[2] + " = @Dependiente", new SqlParameter("@Titular", titular), new SqlParameter("@Dependiente", dependiente)).Rows.Count == 0)
+                {
+                    MessageBox.Show(String.Format("{0} no está registrado como dependiente de {1}.", dependiente, titular));
+                    return false;
+                }
+                return true;
+            }
+            catch (Exception ex)
+            {
+                MessageBox.Show(String.Format("Clinica_DependienteBeneficiario: {0}", ex.Message));
+                return false;
+            }
+        }
+
+        /// <summary>
+        /// Book clínica. Escribe la edad en años cumplidos a hoy. Parámetros: fecha de nacimiento;edad.
+        /// </summary>
+        private static bool Clinica_CalcularEdad(dynamic Book, dynamic sender)
+        {
+            try
+            {
+                string[] p = Parametros(sender);
+                DateTime nacimiento = DateTime.Parse(Valor(Book, p[0]));
+                int edad = DateTime.Today.Year - nacimiento.Year;
+                if (nacimiento.Date > DateTime.Today.AddYears(-edad))
+                    edad--;
+                Escribe(Book, p[1], edad.ToString());
+                return true;
+            }
+            catch (Exception ex)
+            {
+                MessageBox.Show(String.Format("Clinica_CalcularEdad: {0}", ex.Message));
+                return false;
+            }
+        }
+
+        /// <summary>
+        /// Book clínica SINF. Escribe el atributo NumAutorizacion del XML. Parámetros: ruta del XML;autorización.
+        /// </summary>
+        private static bool Clinica_SINF_ExtraerNumAutorizacionXML(dynamic Book, dynamic sender)
+        {
+            try
+            {
+                string[] p = Parametros(sender);
+                string archivo = Valor(Book, p[0]);
+                XAttribute autorizacion = File.Exists(archivo) ? XDocument.Load(archivo).Descendants().Attributes("NumAutorizacion").FirstOrDefault() : null;
+                if (autorizacion == null)
+                {
+                    MessageBox.Show(String.Format("El archivo {0} no existe o no tiene el atributo NumAutorizacion.", archivo));
+                    return false;
+                }
+                Escribe(Book, p[1], autorizacion.Value);
+                return true;
+            }
+            catch (Exception ex)
+            {
+                MessageBox.Show(String.Format("Clinica_SINF_ExtraerNumAutorizacionXML: {0}", ex.Message));
+                return false;
+            }
+        }
+
+        /// <summary>
+        /// Book clínica pólizas de pacientes. Copia la lista de precios de la póliza en el campo del encabezado. Parámetros: book de pólizas;campo de la póliza;campo de la lista.
+        /// </summary>
+        private static bool Clinica_PolizasPacientes_CampoEncabezado_ListaDePrecio(dynamic Book, dynamic sender)
+        {
+            try
+            {
+                string[] p = Parametros(sender);
+                DataRow poliza = Renglon(Book, p[0], p[1]);
+                if (poliza == null)
+                    return false;
+                Escribe(Book, p[2], poliza["ListaDePrecio"].ToString());
+                return true;
+            }
+            catch (Exception ex)
+            {
+                MessageBox.Show(String.Format("Clinica_PolizasPacientes_CampoEncabezado_ListaDePrecio: {0}", ex.Message));
+                return false;
+            }
+        }
+
+        /// <summary>
+        /// Book clínica. Abre el registro de la póliza (el elemento del book de pólizas con su NUM_DOC). Parámetros: book de pólizas;campo de la póliza.
+        /// </summary>
+        private static bool Clinica_AccesoDirectoPoliza(dynamic Book, dynamic sender)
+        {
+            try
+            {
+                string[] p = Parametros(sender);
+                DataRow poliza = Renglon(Book, p[0], p[1]);
+                if (poliza == null)
+                    return false;
+                new CLS_eBookElement().ExecuteBook(new CLS_Book().GetId(p[0]), new Hashtable { { "NUM_DOC", poliza["NUM_DOC"] } });
+                return true;
+            }
+            catch (Exception ex)
+            {
+                MessageBox.Show(String.Format("Clinica_AccesoDirectoPoliza: {0}", ex.Message));
+                return false;
+            }
+        }
+
+        /// <summary>
+        /// Book clínica cxc retenciones. Copia RFC, Total, UUID y Fecha de la factura en los mismos campos. Parámetros: book de facturas;campo del folio.
+        /// </summary>
+        private static bool Clinica_cxcRetencion_DatosFactura(dynamic Book, dynamic sender)
+        {
+            try
+            {
+                string[] p = Parametros(sender);
+                DataRow factura = Renglon(Book, p[0], p[1]);
+                if (factura == null)
+                    return false;
+                Copia(Book, factura, "RFC", "Total", "UUID", "Fecha");
+                return true;
+            }
+            catch (Exception ex)
+            {
+                MessageBox.Show(String.Format("Clinica_cxcRetencion_DatosFactura: {0}", ex.Message));
+                return false;
+            }
+        }
+
+        /// <summary>
+        /// Book ventas Ecuador. Revisa el número de la factura manual: establecimiento y punto de emisión de 3 dígitos, secuencial de hasta 9 (se escribe con 9). Parámetros: establecimiento;punto de emisión;secuencial.
+        /// </summary>
+        private static bool Ecuador_DatosFacturaManual(dynamic Book, dynamic sender)
+        {
+            try
+            {
+                string[] p = Parametros(sender);
+                string secuencial = Valor(Book, p[2]);
+                if (!Regex.IsMatch(Valor(Book, p[0]), "^[0-9]{3}$") || !Regex.IsMatch(Valor(Book, p[1]), "^[0-9]{3}$") || !Regex.IsMatch(secuencial, "^[0-9]{1,9}$"))
+                {
+                    MessageBox.Show("El número de la factura manual no es válido: establecimiento y punto de emisión de 3 dígitos, secuencial de hasta 9 dígitos.");
+                    return false;
+                }
+                Escribe(Book, p[2], secuencial.PadLeft(9, '0'));
+                return true;
+            }
+            catch (Exception ex)
+            {
+                MessageBox.Show(String.Format("Ecuador_DatosFacturaManual: {0}", ex.Message));
+                return false;
+            }
+        }
+
+        /// <summary>
+        /// Book GSM contratos. Habilita los campos del tipo de renta del contrato (FIJA o VARIABLE) y deshabilita los otros. Parámetros: tipo;campos de renta fija…;|;campos de renta variable….
+        /// </summary>
+        private static bool GSM_Contratos_TipoDeRenta(dynamic Book, dynamic sender)
+        {
+            try
+            {
+                string[] p = Parametros(sender);
+                string tipo = Valor(Book, p[0]).ToUpper(), renta = "FIJA";
+                for (int i = 1; i < p.Length; i++)
+                {
+                    if (p[i] == "|")
+                    {
+                        renta = "VARIABLE";
+                        continue;
+                    }
+                    string Campo = p[i];
+                    bool Habilitar = tipo == renta;
+                    Book.objDocumentUI.EnableField(ref Campo, ref Habilitar);
+                }
+                return true;
+            }
+            catch (Exception ex)
+            {
+                MessageBox.Show(String.Format("GSM_Contratos_TipoDeRenta: {0}", ex.Message));
+                return false;
+            }
+        }
+
+        /// <summary>
+        /// Book GSM contratos de rentas. Escribe el importe: capital × tasa anual / 100 × días / 360, a centavos. Parámetros: capital;tasa anual;días;importe.
+        /// </summary>
+        private static bool GSM_ContratosRentas_CalculaImporte(dynamic Book, dynamic sender)
+        {
+            try
+            {
+                string[] p = Parametros(sender);
+                Escribe(Book, p[3], (Numero(Book, p[0]) * Numero(Book, p[1]) / 100 * Numero(Book, p[2]) / 360).ToString("0.00"));
+                return true;
+            }
+            catch (Exception ex)
+            {
+                MessageBox.Show(String.Format("GSM_ContratosRentas_CalculaImporte: {0}", ex.Message));
+                return false;
+            }
+        }
+
+        /// <summary>
+        /// Book SINF. Pone el cursor en el campo de la cuenta contable (el del parámetro; CveCtaContable cuando no hay).
+        /// </summary>
+        private static bool ApuntarFocoCveContable(dynamic Book, dynamic sender)
+        {
+            try
+            {
+                string campo = sender.Field.FunctionInParameters;
+                Book.BookHeaderXtraUserControlPrincipal.objDocumentUI.RawFieldsHeader[String.IsNullOrWhiteSpace(campo) ? "CveCtaContable" : campo.Trim()].Focus();
+                return true;
+            }
+            catch (Exception ex)
+            {
+                MessageBox.Show(String.Format("ApuntarFocoCveContable: {0}", ex.Message));
+                return false;
+            }
+        }
+
+        /// <summary>
+        /// Los nombres de campo de FunctionInParameters, separados por ';'.
+        /// </summary>
+        private static string[] Parametros(dynamic sender)
+        {
+            return ((string)sender.Field.FunctionInParameters).Split(';').Select(p => p.Trim()).ToArray();
+        }
+
+        private static string Valor(dynamic Book, string campo)
+        {
+            return Book.BookHeaderXtraUserControlPrincipal.objDocumentUI.GetFieldValue(campo).ToString().Trim();
+        }
+
+        /// <summary>
+        /// El valor numérico del campo; 0 cuando está vacío.
+        /// </summary>
+        private static decimal Numero(dynamic Book, string campo)
+        {
+            string valor = Valor(Book, campo);
+            return valor == "" ? 0 : decimal.Parse(valor);
+        }
+
+        private static void Escribe(dynamic Book, string campo, string valor)
+        {
+            Book.BookHeaderXtraUserControlPrincipal.objDocumentUI.WriteinHeaderField(campo, ref valor);
+        }
+
+        /// <summary>
+        /// Copia las columnas del renglón en los campos del encabezado del mismo nombre.
+        /// </summary>
+        private static void Copia(dynamic Book, DataRow renglon, params string[] campos)
+        {
+            foreach (string campo in campos)
+                Escribe(Book, campo, renglon[campo].ToString().Trim());
+        }
+
+        /// <summary>
+        /// Los valores de la columna, separados por comas.
+        /// </summary>
+        private static string Lista(DataTable tabla, string columna)
+        {
+            return String.Join(",", tabla.Rows.Cast<DataRow>().Select(r => r[columna].ToString().Trim()));
+        }
+
+        /// <summary>
+        /// El documento vivo del book cuyo NUM_DOC es el folio del campo; null, con un aviso, cuando no existe.
+        /// </summary>
+        private static DataRow Renglon(dynamic Book, string libro, string campoFolio)
+        {
+            string valor = Valor(Book, campoFolio);
+            int folio;
+            DataRow renglon = int.TryParse(valor, out folio) ? new BackEndGeneric(FwGlobals.g_objAppManager).GetCatalogData(libro, "NUM_DOC = @Folio", new SqlParameter("@Folio", folio)).Rows.Cast<DataRow>().FirstOrDefault() : null;
+            if (renglon == null)
+                MessageBox.Show(String.Format("No existe el documento {0} en el book {1}.", valor, libro));
+            return renglon;
+        }
+
+        /// <summary>
+        /// Horas entre las fechas de los campos de inicio y fin; null, con un aviso, cuando falta una o el fin es anterior al inicio.
+        /// </summary>
+        private static double? Horas(dynamic Book, string inicio, string fin)
+        {
+            string valorInicio = Valor(Book, inicio), valorFin = Valor(Book, fin);
+            DateTime desde, hasta;
+            if (!DateTime.TryParse(valorInicio, out desde) || !DateTime.TryParse(valorFin, out hasta))
+            {
+                MessageBox.Show("Falta la fecha de inicio o la de fin del evento.");
+                return null;
+            }
+            if (hasta < desde)
+            {
+                MessageBox.Show("La fecha de fin del evento es anterior a la de inicio.");
+                return null;
+            }
+            return (hasta - desde).TotalHours;
+        }
+
+        /// <summary>
+        /// Escribe en el campo el precio del producto en la lista 1-4 (ValorUnitario, PrecioDeVenta2..4); false, con un aviso, cuando no existen.
+        /// </summary>
+        private static bool PrecioDeLista(dynamic Book, string clave, string lista, string campoPrecio)
+        {
+            CLS_ProductInfo producto = new CLS_ProductDAO().GetEntityObject(clave);
+            int n;
+            if (producto == null || !int.TryParse(lista, out n) || n < 1 || n > 4)
+            {
+                MessageBox.Show(String.Format("El producto {0} no está en el catálogo o la lista de precios {1} no existe (1 a 4).", clave, lista));
+                return false;
+            }
+            Escribe(Book, campoPrecio, new[] { producto.Price, producto.Price2, producto.Price3, producto.Price4 }[n - 1].ToString("0.00"));
+            return true;
+        }
+
+        private static readonly string[] Unidades = "CERO,UNO,DOS,TRES,CUATRO,CINCO,SEIS,SIETE,OCHO,NUEVE,DIEZ,ONCE,DOCE,TRECE,CATORCE,QUINCE,DIECISEIS,DIECISIETE,DIECIOCHO,DIECINUEVE,VEINTE,VEINTIUNO,VEINTIDOS,VEINTITRES,VEINTICUATRO,VEINTICINCO,VEINTISEIS,VEINTISIETE,VEINTIOCHO,VEINTINUEVE".Split(',');
+        private static readonly string[] Decenas = ",,,TREINTA,CUARENTA,CINCUENTA,SESENTA,SETENTA,OCHENTA,NOVENTA".Split(',');
+        private static readonly string[] Centenas = ",CIENTO,DOSCIENTOS,TRESCIENTOS,CUATROCIENTOS,QUINIENTOS,SEISCIENTOS,SETECIENTOS,OCHOCIENTOS,NOVECIENTOS".Split(',');
+
+        /// <summary>
+        /// El número en letras, en mayúsculas (1521: MIL QUINIENTOS VEINTIUNO).
+        /// </summary>
+        private static string Letras(long n)
+        {
+            if (n >= 1000000)
+                return (n < 2000000 ? "UN MILLON" : Un(Letras(n / 1000000)) + " MILLONES") + Resto(n % 1000000);
+            if (n >= 1000)
+                return (n < 2000 ? "MIL" : Un(Letras(n / 1000)) + " MIL") + Resto(n % 1000);
+            if (n >= 100)
+                return n == 100 ? "CIEN" : Centenas[n / 100] + Resto(n % 100);
+            if (n >= 30)
+                return Decenas[n / 10] + (n % 10 > 0 ? " Y " + Unidades[n % 10] : "");
+            return Unidades[n];
+        }
+
+        private static string Resto(long n)
+        {
+            return n > 0 ? " " + Letras(n) : "";
+        }
+
+        /// <summary>
+        /// UNO se acorta a UN delante de MIL, MILLONES y PESOS.
+        /// </summary>
+        private static string Un(string letras)
+        {
+            return letras.EndsWith("UNO") ? letras.Substring(0, letras.Length - 1) : letras;
         }
     }
 }

@@ -14,6 +14,12 @@ Module Program
         Dim Id = Productos.Insert(New LORVAVEX.MINETRA.CoreFoundation.eBOOK.EntityObjects.DefaultBooks.CLS_ProductInfo With {.Code = Clave, .Name = "Tornillo", .Price = 12.5D, .CurrencyId = 1, .CategoryId = 1})
         Dim Producto = Productos.GetEntityObject(Clave)
         Console.WriteLine("Producto {0}: {1} {2} {3}", Id, Producto.Code, Producto.Name, Producto.Price)
+        ' Parte 003: un cliente guardado y encontrado otra vez por su RFC.
+        Dim Clientes As New LORVAVEX.MINETRA.CoreFoundation.eBOOK.BusinessLayer.DefaultBooks.Client
+        Dim Rfc = "XAXX" & Now.ToString("yyMMddHHmmss")
+        Dim IdCliente = Clientes.Save(New LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects.DefaultBooks.CLS_ClientInfo With {.RFC = Rfc, .NombreComercial = "Cliente de ejemplo", .RazonSocial = "Cliente de ejemplo SA de CV"})
+        Console.WriteLine("Cliente {0} guardado; por RFC {1}: {2}", IdCliente, Rfc, Clientes.GetClient(Rfc).NombreComercial)
+
         ' Parte 004: permisos de menú de los usuarios de ejemplo en Excel y un botón de tipo Process.
         Dim CallBack As New BackgroundTask.CLS_BackgroundCallBack
         AddHandler CallBack.EventFired, Sub(Info) Console.WriteLine("{0} {1}", Info.StepCustom, Info.StrValue)

@@ -1,4 +1,4 @@
-Imports LORVAVEX.MINETRA.CoreFoundation.eBOOK.EntityObjects.DefaultBooks
+Imports LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects.DefaultBooks
 Imports LORVAVEX.PROCNASA.DataAccess
 Namespace eBook.BusinessLayer.DefaultBooks
     ''' <summary>

@@ -1,4 +1,4 @@
-Namespace eBOOK.EntityObjects.DefaultBooks
+Namespace eBook.EntityObjects.DefaultBooks
     ''' <summary>
     ''' Una cuenta del catálogo de cuentas contables (book eCuentasContables).
     ''' </summary>
