@@ -13,7 +13,7 @@ static class CfdiService
 
     public static async Task Run()
     {
-        var folder = Path.Combine(Path.GetDirectoryName(Source())!, "cfdi");
+        var folder = Path.Combine(Path.GetDirectoryName(Source()), "cfdi");
         var listener = new HttpListener();
         listener.Prefixes.Add("http://127.0.0.1:5091/");
         listener.Start();
@@ -21,10 +21,10 @@ static class CfdiService
         {
             var context = await listener.GetContextAsync();
             var serie = (await JsonSerializer.DeserializeAsync<JsonElement>(context.Request.InputStream)).GetProperty("Serie").GetString();
-            var cfdi = Directory.GetFiles(folder, "*.xml").Select(f => XDocument.Load(f).Root!).FirstOrDefault(r => (string?)r.Attribute("Serie") == serie);
+            var cfdi = Directory.GetFiles(folder, "*.xml").Select(f => XDocument.Load(f).Root).FirstOrDefault(r => (string)r.Attribute("Serie") == serie);
             var answer = cfdi == null
                 ? new { status = "NO ENCONTRADO", sello = "", xmlresp = "" }
-                : new { status = "Vigente", sello = (string)cfdi.Attribute("Sello")!, xmlresp = cfdi.ToString() };
+                : new { status = "Vigente", sello = (string)cfdi.Attribute("Sello"), xmlresp = cfdi.ToString() };
             await JsonSerializer.SerializeAsync(context.Response.OutputStream, answer);
             context.Response.Close();
         }

@@ -1,7 +1,11 @@
-// Stand-ins for the outside services that the parts reach over the network, each on 127.0.0.1 in a file of its own.
-using System;
-using System.Threading.Tasks;
-
-var services = new[] { LicenseService.Run(), CfdiService.Run() };
+// Stand-ins for the outside services, each on 127.0.0.1 in its own file: to add one, add its Run() line below.
+Task[] services =
+{
+    SmtpReceiver.Run(),
+    SendGridReceiver.Run(),
+    CfdiService.Run(),
+    LicenseService.Run(),
+};
+foreach (var service in services) if (service.IsFaulted) await service;
 Console.WriteLine("listening");
 await await Task.WhenAny(services);

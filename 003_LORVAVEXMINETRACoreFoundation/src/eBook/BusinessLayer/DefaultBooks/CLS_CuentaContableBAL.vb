@@ -21,7 +21,7 @@ Namespace eBook.BusinessLayer.DefaultBooks
         ''' </summary>
         Public Function GetCuentaInfo(ByVal CveCtaContable As String) As CLS_CuentaContableInfo
             Dim DATA = GetCuentasContablesExt("CveCtaContable", CveCtaContable)
-            If DATA.Rows.Count = 0 Then Return Nothing
+            If CveCtaContable = "" OrElse DATA.Rows.Count = 0 Then Return Nothing
             Return New CLS_CuentaContableInfo With {.CveCtaContable = DATA.Rows(0)("CveCtaContable").ToString.Trim, .Categoria = DATA.Rows(0)("Categoria").ToString.Trim}
         End Function
 
