@@ -27,6 +27,9 @@ Module Program
         Console.WriteLine(New LORVAVEX.MINETRA.WinForms.DORVOVIK.BusinessLayer.CLS_UserPermitions().Exportacion_Modulos_Opciones_Usuarios(CallBack, Archivo))
         Dim Boton As New LORVAVEX.MINETRA.CoreFoundation.eBOOK.EntityObjects.InternalBooks.CLS_ButtonInfo With {.ProcessType = LORVAVEX.MINETRA.CoreFoundation.eBOOK.EntityObjects.InternalBooks.CLS_ButtonInfo.eType.Process, .ExeFullPath = "\bin\echo", .ExeParameters = "&USR FOLIO"}
         Call New LORVAVEX.MINETRA.WinForms.eBook.CLS_Process().ExecuteProcess(Boton, New Hashtable From {{"FOLIO", 42}})
+
+        ' Parte 005: un correo por el sustituto SMTP (queda en $MINETRA_OUT/smtp).
+        BusinessLayer.CLS_Email.SendEmailMessage("127.0.0.1", 2525, "", "", "sistema@minetra.test", "MINETRA", "ana@minetra.test", "Ejemplo", "Hola desde el ejemplo")
     End Sub
 
 End Module

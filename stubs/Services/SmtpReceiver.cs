@@ -30,7 +30,7 @@ static class SmtpReceiver
         var reader = new StreamReader(stream, Encoding.Latin1);
         var writer = new StreamWriter(stream, Encoding.Latin1) { NewLine = "\r\n", AutoFlush = true };
         await writer.WriteLineAsync("220 127.0.0.1 SMTP");
-        string? line;
+        string line;
         while ((line = await reader.ReadLineAsync()) != null)
         {
             switch (line.Split(' ')[0].ToUpperInvariant())
@@ -40,7 +40,8 @@ static class SmtpReceiver
                     break;
                 case "STARTTLS":
                     await writer.WriteLineAsync("220 Ready to start TLS");
-                    var tls = new SslStream(stream);
+                    // Mono's SmtpClient offers only TLS 1.0, which OpenSSL 3 accepts only at security level 0, as AllowNoEncryption sets.
+                    var tls = new SslStream(stream, false, null, null, EncryptionPolicy.AllowNoEncryption);
                     await tls.AuthenticateAsServerAsync(certificate);
                     stream = tls;
                     reader = new StreamReader(stream, Encoding.Latin1);
