@@ -1,14 +1,12 @@
 #!/bin/bash
 # Starts the stand-ins (built beforehand) in the background: the SQL Server stand-in on 127.0.0.1:14330 and
-# stubs/Services (CFDI web service 5091, licence service 5092).
+# stubs/Services (SMTP 2525, SendGrid API 5090, CFDI web service 5091, licence service 5092).
 cd "$(dirname "$0")/.."
 mkdir -p /tmp/minetra
 up() { (exec 3<>/dev/tcp/127.0.0.1/$1) 2>/dev/null; }
 if ! up 14330; then
-  args=(--schema database/schema.sql)
-  for f in $(ls database/parts/*.sql 2>/dev/null | sort); do args+=(--schema "$f"); done
   dll=$(ls -t stubs/SqlServer/bin/*/net10.0/SqlServer.dll | head -1)
-  nohup dotnet "$dll" --port 14330 --data "${MINETRA_DATA:-/tmp/minetra/data}" "${args[@]}" > /tmp/minetra/sqlserver.log 2>&1 &
+  nohup dotnet "$dll" --port 14330 --data "${MINETRA_DATA:-/tmp/minetra/data}" --schema database/schema.sql > /tmp/minetra/sqlserver.log 2>&1 &
   echo $! > /tmp/minetra/sqlserver.pid
   for i in $(seq 60); do up 14330 && break; sleep 0.5; done
   up 14330 || { echo "SqlServer stand-in did not answer on 14330 (see /tmp/minetra/sqlserver.log)" >&2; exit 1; }
