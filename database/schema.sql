@@ -539,7 +539,7 @@ INSERT INTO dbELEMENTOS (Id, Nombre, Sentencia) VALUES (5, N'Marcar sesión proc
 INSERT INTO dbCONFIG99 (SendingMethod, Credentials, NameApp, ApiKey, Sender)
 VALUES ('SMTP', '{"installed":{"client_id":"minetra","client_secret":"minetra"}}', 'MINETRA', 'SG.minetra', 'sistema@minetra.test');
 
--- Parte 002 (xBook): catálogo de cuentas contables, los books que leen los hooks y el elemento que abre la póliza.
+-- Parte 002 (xBook): catálogo de cuentas contables, los books que leen los hooks, el elemento que abre la póliza y el emisor que lee GarberexConsultSF.
 CREATE TABLE eCuentasContablesENC (NUM_DOC INT NOT NULL PRIMARY KEY, CveCtaContable NVARCHAR(50) NULL, Descripcion NVARCHAR(300) NULL,
     CveCtaMayor NVARCHAR(50) NULL, Categoria NVARCHAR(50) NULL, Temporal NVARCHAR(1) NULL);
 CREATE TABLE ePrefacturaENC (NUM_DOC INT NOT NULL PRIMARY KEY, Pais NVARCHAR(100) NULL, Estado NVARCHAR(100) NULL);
@@ -574,3 +574,4 @@ INSERT INTO eBeneficiarioENC (NUM_DOC, Titular, Dependiente) VALUES (1, N'Ana L�
 INSERT INTO eMatriculaENC (NUM_DOC, Matricula, Nombre) VALUES (1, 1, N'Ana López');
 
 INSERT INTO dbELEMENTOS (Id, Nombre, Sentencia) VALUES (356, N'Póliza del paciente', 'SELECT * FROM ePolizaPacienteENC WHERE NUM_DOC = @NUM_DOC');
+INSERT INTO dbEmpresasENC (NUM_DOC, EsEmiFact, CveSATRegimenFiscal, RFC, RazonSocial) VALUES (1, 1, N'601', N'EKU9003173C9', N'Empresa emisora');
