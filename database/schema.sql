@@ -350,8 +350,7 @@ CREATE TABLE crmHotelENC (
 
 CREATE TABLE crmHotelCompanyENC (
     NUM_DOC INT NOT NULL PRIMARY KEY,
-    OriEmp INT NULL
-,
+    OriEmp INT NULL,
     CveCia NVARCHAR(100) NULL,
     NomCia NVARCHAR(100) NULL,
     TypTab NVARCHAR(100) NULL,
@@ -396,8 +395,7 @@ CREATE TABLE crmHotelCompanyRelationENC (
 -- Books del back end MINETRA destino que replica CLS_HotelCompanyBAL.
 CREATE TABLE F_TAB_EST (
     NUM_DOC INT NOT NULL PRIMARY KEY,
-    oriemp BIT NULL
-,
+    oriemp BIT NULL,
     clave NVARCHAR(100) NULL,
     desc1 NVARCHAR(100) NULL,
     typtab NVARCHAR(100) NULL,

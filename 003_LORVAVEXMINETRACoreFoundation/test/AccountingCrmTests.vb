@@ -5,7 +5,6 @@ Imports LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.DefaultBooks
 Imports LORVAVEX.MINETRA.CoreFoundation.CRM.BusinessLayer
 Imports LORVAVEX.MINETRA.CoreFoundation.CRM.EntityObjects
 Imports LORVAVEX.MINETRA.BackEndCore
-Imports System.Threading.Tasks
 
 ''' <summary>
 ''' Contabilidad electrónica (Guardata, licencias) y CRM de hoteles (issues 7 y 8) contra el sustituto de SQL Server.

@@ -9,6 +9,9 @@ Imports LORVAVEX.MINETRA.CoreFoundation.eBook.DataLayer.DefaultBooks
 Imports LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects
 Imports LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects.InternalBooks
 
+' Las clases de prueba comparten GLOBAL.CONFIG: corren una tras otra.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' Marco de books detrás de Client y CLS_SupplierBAL (issue 5) contra el sustituto de SQL Server.
 ''' </summary>
