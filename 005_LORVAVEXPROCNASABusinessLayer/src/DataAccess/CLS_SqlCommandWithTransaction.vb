@@ -23,11 +23,7 @@ Namespace Global.LORVAVEX.PROCNASA.DataAccess
 
         Public Function ExecuteDatable(Sql As String, ParamArray Parameters As SqlParameter()) As DataTable
             Using Command = CreateCommand(Sql, Parameters)
-                Dim Result As New DataTable
-                Using Adapter As New SqlDataAdapter(Command)
-                    Adapter.Fill(Result)
-                End Using
-                Return Result
+                Return SqlHelper.Fill(Command)
             End Using
         End Function
 

@@ -9,13 +9,20 @@ Namespace Global.LORVAVEX.PROCNASA.DataAccess
             Using Connection As New SqlConnection(ConnectionString)
                 Using Command As New SqlCommand(Sql, Connection)
                     Command.Parameters.AddRange(Parameters)
-                    Dim Result As New DataTable
-                    Using Adapter As New SqlDataAdapter(Command)
-                        Adapter.Fill(Result)
-                    End Using
-                    Return Result
+                    Return Fill(Command)
                 End Using
             End Using
+        End Function
+
+        ''' <summary>
+        ''' Los renglones que devuelve el comando (también el de una transacción).
+        ''' </summary>
+        Friend Shared Function Fill(Command As SqlCommand) As DataTable
+            Dim Result As New DataTable
+            Using Adapter As New SqlDataAdapter(Command)
+                Adapter.Fill(Result)
+            End Using
+            Return Result
         End Function
 
         Public Shared Function ExecuteNonQuery(Sql As String, ConnectionString As String, Optional CommandTimeout As Integer = 30) As Integer
