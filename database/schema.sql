@@ -122,7 +122,7 @@ INSERT INTO dbPLANTILLAS_CAMPOS (Id, TemplateId, FieldName, SectionType, Descrip
 INSERT INTO dbPLANTILLAS_CAMPOS (Id, TemplateId, FieldName, SectionType, Description, FieldType, Length, Hide, HelpId, BindingField) VALUES (152, 150, N'CveCtaContable', N'E', N'Cuenta Contable', N'CLAVE', 50, 1, 0, NULL);
 INSERT INTO dbPLANTILLAS_CAMPOS (Id, TemplateId, FieldName, SectionType, Description, FieldType, Length, Hide, HelpId, BindingField) VALUES (153, 150, N'cxpFormaPago', N'E', N'Forma de Pago', N'CLAVE', 100, 1, 0, NULL);
 INSERT INTO dbPLANTILLAS_CAMPOS (Id, TemplateId, FieldName, SectionType, Description, FieldType, Length, Hide, HelpId, BindingField) VALUES (154, 150, N'UsoCFDI', N'E', N'Uso CFDI', N'CLAVE', 100, 0, 0, NULL);
-INSERT INTO dbPLANTILLAS_CAMPOS (Id, TemplateId, FieldName, SectionType, Description, FieldType, Length, Hide, HelpId, BindingField) VALUES (155, 150, N'cveEjecutivo', N'E', N'Ejecutivo de Ventas', N'CLAVE', 50, 0, 0, N'cveEjecutivo');
+INSERT INTO dbPLANTILLAS_CAMPOS (Id, TemplateId, FieldName, SectionType, Description, FieldType, Length, Hide, HelpId, BindingField) VALUES (155, 150, N'cveEjecutivo', N'E', N'Ejecutivo de Ventas', N'CLAVE', 50, 0, 1, N'cveEjecutivo');
 INSERT INTO dbPLANTILLAS_CAMPOS (Id, TemplateId, FieldName, SectionType, Description, FieldType, Length, Hide, HelpId, BindingField) VALUES (156, 151, N'CveCtaContable', N'E', N'Cuenta Contable', N'CLAVE', 50, 1, 0, NULL);
 INSERT INTO dbPLANTILLAS_CAMPOS (Id, TemplateId, FieldName, SectionType, Description, FieldType, Length, Hide, HelpId, BindingField) VALUES (157, 151, N'cxpFormaPago', N'E', N'Forma de Pago', N'CLAVE', 100, 1, 0, NULL);
 INSERT INTO dbPLANTILLAS_CAMPOS (Id, TemplateId, FieldName, SectionType, Description, FieldType, Length, Hide, HelpId, BindingField) VALUES (158, 151, N'UsoCFDI', N'E', N'Uso CFDI', N'CLAVE', 100, 0, 0, NULL);
@@ -130,6 +130,8 @@ INSERT INTO dbPLANTILLAS_CAMPOS (Id, TemplateId, FieldName, SectionType, Descrip
 -- Ayudas, subconjuntos, agendas e integradores (Id asignado como el mayor + 1).
 CREATE TABLE dbTAB_EST (Id INT NOT NULL PRIMARY KEY, Description NVARCHAR(100) NOT NULL, Code NVARCHAR(50) NULL, Field1 NVARCHAR(100) NULL, Field2 NVARCHAR(100) NULL,
     Header1 NVARCHAR(100) NULL, Header2 NVARCHAR(100) NULL, TableName NVARCHAR(100) NULL, Status INT NULL);
+-- La ayuda de ejecutivos del campo cveEjecutivo de eClient, como la crea CLS_EjecutivoVentasBAL.GetOrCreateHelpCveEjecutivo.
+INSERT INTO dbTAB_EST (Id, Description, Code, Field1, Field2, Header1, Header2, TableName, Status) VALUES (1, N'AYUDA-EjecutivosVentas', N'AF4-158', N'cveEjecutivo', N'Nombre', N'Clave', N'Ejecutivo', N'eSalesExecutiveENC', 1);
 CREATE TABLE dbSUBCONJUNTOS (Id INT NOT NULL PRIMARY KEY, Code NVARCHAR(50) NOT NULL, Title NVARCHAR(100) NULL, SourceId INT NULL, SourceType INT NULL,
     AllowEdit BIT NULL, AllowNew BIT NULL, DisplayEmailButton BIT NULL, DisplayExcelButton BIT NULL, DisplayPreviewButton BIT NULL);
 CREATE TABLE dbAGENDAS (Id INT NOT NULL PRIMARY KEY, BookId INT NULL, Code NVARCHAR(50) NOT NULL, Name NVARCHAR(100) NULL, Description NVARCHAR(250) NULL,

@@ -42,6 +42,17 @@ Public Class AccountingCrmTests
     <Fact> Public Sub StringConexionRefusedByLicenseService()
         Dim ex = Assert.Throws(Of Exception)(Function() New CLS_ContabilidadElectronicaSINFbal().GetStringConexionGuardata(-1))
         Assert.Matches("CLS_LicenseServiceProxy.LicenseServiceActive: .*403", ex.Message)
+        ' Una carpeta con las respuestas del servicio no es el servicio.
+        Dim Folder = IO.Path.Combine(IO.Path.GetTempPath, Guid.NewGuid.ToString("N"))
+        IO.Directory.CreateDirectory(IO.Path.Combine(Folder, "projects"))
+        IO.File.WriteAllText(IO.Path.Combine(Folder, "active"), "")
+        Dim Project As New LORVAVEX.MINETRA.CoreFoundation.CHK_NET.EntityObjects.CLS_ProjectInfo With {.EbookServer = "srv", .EbookDatabase = "T003G"}
+        Using Writer As New IO.StreamWriter(IO.Path.Combine(Folder, "projects", "-1"))
+            Call New Xml.Serialization.XmlSerializer(Project.GetType).Serialize(Writer, Project)
+        End Using
+        [GLOBAL].CONFIG.LicenseServiceUrl = Folder
+        ex = Assert.Throws(Of Exception)(Function() New CLS_ContabilidadElectronicaSINFbal().GetStringConexionGuardata(-1))
+        Assert.Equal("CLS_LicenseServiceProxy.LicenseServiceActive: El servicio de licencias debe estar en una dirección http o https.", ex.Message)
     End Sub
 
     <Fact> Public Sub IdsXMLsAgrupados()

@@ -115,6 +115,13 @@ Public Class ClientSupplierTests
         Assert.Equal("Nota", Suppliers.FindBy(New CLS_SupplierInfo With {.RFC = Info.RFC}).Single.Observaciones)
     End Sub
 
+    <Fact> Public Sub SupplierSaveGoesToTheDatabaseOfTheBal()
+        Dim Other = Sys.Replace("T003", "T003B"), Info As New CLS_SupplierInfo With {.RFC = Code(13)}
+        Info.Id = New CLS_SupplierBAL With {.ConnectionString = Other}.Save(Info)
+        Assert.Equal(Info.Id, New CLS_SupplierBAL With {.ConnectionString = Other}.GetEntityObjectByRfc(Info.RFC).Id)
+        Assert.Null(New CLS_SupplierBAL().GetEntityObjectByRfc(Info.RFC))
+    End Sub
+
     <Fact> Public Sub FindByInTransactionSeesUncommittedRowsUntilRollback()
         Dim Rfc = Code(13), Id = Rnd.Next(1000000, 2000000)
         Using Tx As New CLS_SqlCommandWithTransaction(Sys)

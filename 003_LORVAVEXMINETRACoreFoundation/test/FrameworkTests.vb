@@ -32,10 +32,10 @@ Public Class FrameworkTests
         Assert.Equal(Ids, {Client.GetOrCreateHelp(), Client.GetOrCreateRFCHelp(), Client.GetHelpCatalogoBancosSAT(), CLS_SupplierBAL.GetSupplierHelpConfiguration()})
         Assert.Equal(4, Ids.Where(Function(i) i > 0).Distinct.Count)
         Assert.Equal(1, SqlHelper.ExecuteScalar("select count(*) from dbTAB_EST where Description = 'AYUDA-Empresas2'", Cs))
-        Dim Field = Campo(150, "cveEjecutivo")
-        Field.HelpId = CLS_EjecutivoVentasBAL.GetOrCreateHelpCveEjecutivo()
-        Field.Save()
-        Assert.Equal(Field.HelpId, New Client().GetBindingTable("cveEjecutivo"))
+        Dim Ejecutivos = New Client().GetBindingTable("cveEjecutivo")
+        Assert.True(Ejecutivos > 0)
+        Assert.Equal(Ejecutivos, CLS_EjecutivoVentasBAL.GetOrCreateHelpCveEjecutivo())
+        Assert.Equal(1, SqlHelper.ExecuteScalar("select count(*) from dbTAB_EST where Description = 'AYUDA-EjecutivosVentas'", Cs))
     End Sub
 
     <Fact> Sub CamposDePlantillaSeGuardan()

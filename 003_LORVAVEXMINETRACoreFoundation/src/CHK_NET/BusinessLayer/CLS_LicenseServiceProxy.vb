@@ -25,9 +25,17 @@ Namespace CHK_NET.BusinessLayer
             End Try
         End Function
 
+        ''' <summary>
+        ''' Sólo por HTTP: otra dirección (una carpeta, un archivo) se rechaza como una negativa del servicio.
+        ''' </summary>
         Private Function Request(ByVal Path As String) As String
+            Dim Address As Uri = Nothing
+            If Not Uri.TryCreate(LORVAVEX.PROCNASA.GLOBAL.CONFIG.LicenseServiceUrl.TrimEnd("/"c) & "/" & Path, UriKind.Absolute, Address) OrElse
+                (Address.Scheme <> Uri.UriSchemeHttp AndAlso Address.Scheme <> Uri.UriSchemeHttps) Then
+                Throw New Exception("El servicio de licencias debe estar en una dirección http o https.")
+            End If
             Using Client As New WebClient
-                Return Client.DownloadString(LORVAVEX.PROCNASA.GLOBAL.CONFIG.LicenseServiceUrl.TrimEnd("/"c) & "/" & Path)
+                Return Client.DownloadString(Address)
             End Using
         End Function
     End Class

@@ -20,8 +20,8 @@ Namespace eBOOK.BusinessLayer.DefaultBooks
         Public Const BookName As String = "eSupplier"
         Dim m_SupplierDAO As New CLS_SupplierDAO
         ''' <summary>
-        ''' The connection string is stored on m_SupplierDAO. Each read method copies it from there
-        ''' into its own DAO, so it has to be set before any call.
+        ''' The connection string is stored on m_SupplierDAO. Each method, Save included, copies it
+        ''' from there into its own DAO, so it has to be set before any call.
         ''' </summary>
         Public Property ConnectionString As String
             Get
@@ -71,8 +71,8 @@ Namespace eBOOK.BusinessLayer.DefaultBooks
         ''' </summary>
         Public Function Save(SupplierInfo As CLS_SupplierInfo) As Integer
             Try
-                m_SupplierDAO = New CLS_SupplierDAO
-                With m_SupplierDAO
+                Dim l_SupplierDAO As New CLS_SupplierDAO
+                With l_SupplierDAO
                     .ConnectionString = ConnectionString
                     If SupplierInfo.Id = 0 Then
                         Return .Insert(SupplierInfo)
