@@ -3,6 +3,13 @@
 # stubs/Services (SMTP 2525, SendGrid API 5090, CFDI web service 5091, licence service 5092).
 cd "$(dirname "$0")/.."
 mkdir -p /tmp/minetra
+# The Gmail sign-in is not rebuilt: a cached token (one, the tests' values) in the FileDataStore folder stands in
+# for it, so CLS_EmailGoogle_BAL opens no browser.
+token="$HOME/.credentials/gmail-dotnet-quickstart.json/Google.Apis.Auth.OAuth2.Responses.TokenResponse-user"
+if [ ! -f "$token" ]; then
+  mkdir -p "$(dirname "$token")"
+  echo '{"access_token":"minetra","refresh_token":"minetra"}' > "$token"
+fi
 up() { (exec 3<>/dev/tcp/127.0.0.1/$1) 2>/dev/null; }
 if ! up 14330; then
   dll=$(ls -t stubs/SqlServer/bin/*/net10.0/SqlServer.dll | head -1)

@@ -72,7 +72,7 @@ Public Class CLS_EmailGoogle_BAL
 
     ''' <summary>
     ''' Client-secrets JSON text for most overloads. SendMail(DisplayName, Email, Subject, Body)
-    ''' opens it as a file path instead.
+    ''' and the two overloads with CC and attachments open it as a file path instead.
     ''' </summary>
     Public Property Credentials As String
 
@@ -720,7 +720,7 @@ Public Class CLS_EmailGoogle_BAL
         Try
 
             Dim credential As UserCredential
-            Using stream As New MemoryStream(System.Text.Encoding.UTF8.GetBytes(Credentials))
+            Using stream As New FileStream(Credentials, FileMode.Open, FileAccess.Read)
                 Dim credPath As String = Environment.GetFolderPath(System.Environment.SpecialFolder.Personal)
                 credPath = Path.Combine(credPath, ".credentials/gmail-dotnet-quickstart.json")
                 credential = GoogleWebAuthorizationBroker.AuthorizeAsync(
@@ -777,7 +777,7 @@ Public Class CLS_EmailGoogle_BAL
             End If
 
             Dim credential As UserCredential
-            Using stream As New MemoryStream(System.Text.Encoding.UTF8.GetBytes(Credentials))
+            Using stream As New FileStream(Credentials, FileMode.Open, FileAccess.Read)
                 Dim credPath As String = Environment.GetFolderPath(System.Environment.SpecialFolder.Personal)
                 credPath = Path.Combine(credPath, ".credentials/gmail-dotnet-quickstart.json")
                 credential = GoogleWebAuthorizationBroker.AuthorizeAsync(
@@ -1286,9 +1286,7 @@ Public Class CLS_EmailGoogle_BAL
         Dim Boundary As String = "====Boundary" & Guid.NewGuid().ToString.Replace("-", "") & "===="
         Dim Sb As New StringBuilder
 
-        For Each email In Emails
-            Sb.AppendLine($"To: {email}")
-        Next
+        Sb.AppendLine("To: " & String.Join(", ", Emails))
         Sb.AppendLine($"From: {DisplayName}")
         Sb.AppendLine($"Subject: {Subject}")
         Sb.AppendLine($"Content-Type: multipart/mixed; boundary=""{Boundary}""")
@@ -1353,10 +1351,6 @@ Public Class CLS_EmailGoogle_BAL
         End If
 
         Sb.AppendLine("MIME-Version: 1.0")
-        Sb.AppendLine($"Content-Type: {If(UseHTML, "text/html", "text/plain")}; charset=utf-8")
-        Sb.AppendLine("Content-Transfer-Encoding: 7bit")
-        Sb.AppendLine()
-        Sb.AppendLine(Body)
 
         If AttachFileList IsNot Nothing AndAlso AttachFileList.Any() Then
             Dim Boundary As String = "boundary_" & Guid.NewGuid().ToString("N")
@@ -1383,6 +1377,11 @@ Public Class CLS_EmailGoogle_BAL
 
             Sb.AppendLine()
             Sb.AppendLine($"--{Boundary}--")
+        Else
+            Sb.AppendLine($"Content-Type: {If(UseHTML, "text/html", "text/plain")}; charset=utf-8")
+            Sb.AppendLine("Content-Transfer-Encoding: 7bit")
+            Sb.AppendLine()
+            Sb.AppendLine(Body)
         End If
 
         Dim msg As String = Convert.ToBase64String(Encoding.UTF8.GetBytes(Sb.ToString())).Replace("+", "-").Replace("/", "_").Replace("=", "")

@@ -15,10 +15,6 @@ Public Class EmailTests
         [GLOBAL].CONFIG = New CLS_ConfigInfo With {.EstuderConnectionString = Cs, .SendGridApiUrl = "http://127.0.0.1:5090"}
         Net.ServicePointManager.ServerCertificateValidationCallback = Function() True
         File.WriteAllText(Adjunto, "Factura")
-        ' Token ya guardado: el inicio de sesión de Google no abre el navegador.
-        Dim Tokens = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.Personal), ".credentials/gmail-dotnet-quickstart.json")
-        Directory.CreateDirectory(Tokens)
-        File.WriteAllText(Path.Combine(Tokens, "Google.Apis.Auth.OAuth2.Responses.TokenResponse-user"), "{""access_token"":""minetra"",""refresh_token"":""minetra""}")
     End Sub
 
     Private Sub Metodo(Nombre As String)
@@ -71,6 +67,38 @@ Public Class EmailTests
         Dim Google As New CLS_EmailGoogle_BAL(Config("Credentials"), Config("NameApp"))
         Assert.Equal("Correo enviado correctamente.", Google.SendMail("sistema@minetra.test", "Sistema", "ana@minetra.test", Asunto, "Hola", False, False).Message)
         Assert.False(New CLS_EmailGoogle_BAL("", "").SendMail("Sistema", {"ana@minetra.test"}, Asunto, "Hola", False, False, {}).Sended)
+    End Sub
+
+    <Fact> Sub GooglePorDestinatarioLlevaElAdjuntoComoParte()
+        Metodo("GOOGLE")
+        CLS_Email.SendEmailMessage("127.0.0.1", 2525, "", "", "sistema@minetra.test", "Sistema", {"ana@minetra.test", "luis@minetra.test"}, Asunto, "Hola", False, False, {Adjunto}, False, True)
+        Dim Correos = Recibidos("gmail")
+        Assert.Equal(2, Correos.Length)
+        For Each Correo In Correos
+            Assert.Contains("multipart/mixed", Correo.Split({vbLf & vbLf}, 2, StringSplitOptions.None)(0))
+            Assert.Contains($"filename=""{Path.GetFileName(Adjunto)}""", Correo)
+        Next
+    End Sub
+
+    <Fact> Sub GoogleConCopiaYAdjuntosLeeLasCredencialesDelArchivo()
+        Dim Credenciales = Path.GetTempFileName()
+        File.WriteAllText(Credenciales, CLS_EmailGoogle_BAL.GetConfigGoogle()("Credentials"))
+        Dim Google As New CLS_EmailGoogle_BAL(Credenciales, "MINETRA")
+        Dim Para As New List(Of String) From {"ana@minetra.test"}, Copia As New List(Of String) From {"jefe@minetra.test"}, Adjuntos As New List(Of String) From {Adjunto}
+        Assert.True(Google.SendMail("sistema@minetra.test", "Sistema", Para, Copia, Asunto, "Hola", Adjuntos).Sended)
+        Assert.True(Google.SendMail(Asunto, "Hola", Para, Copia, Adjuntos).Sended)
+        Dim Correos = Recibidos("gmail")
+        Assert.Equal(2, Correos.Length)
+        For Each Correo In Correos
+            Assert.Contains("Cc: jefe@minetra.test", Correo)
+            Assert.Contains($"filename=""{Path.GetFileName(Adjunto)}""", Correo)
+        Next
+    End Sub
+
+    <Fact> Sub GoogleEvaluadoresEnUnSoloTo()
+        Dim Google As New CLS_EmailGoogle_BAL(CLS_EmailGoogle_BAL.GetConfigGoogle()("Credentials"), "MINETRA")
+        Assert.True(Google.SendMail("Sistema", New List(Of String) From {"ana@minetra.test", "luis@minetra.test"}, Asunto, "Hola", New List(Of String)).Sended)
+        Assert.Contains("To: ana@minetra.test, luis@minetra.test", Recibidos("gmail").Single())
     End Sub
 
     <Fact> Sub RemitenteEnBlanco()
