@@ -1,11 +1,9 @@
 Imports LORVAVEX.PROCNASA.DataAccess
 Namespace eBook
     ''' <summary>
-    ''' Abre un elemento de Minetra por su Id (dbELEMENTOS): una sola ventana muestra los renglones que selecciona su sentencia; un procedimiento solo ejecuta la suya.
+    ''' Abre un elemento de Minetra por su Id (dbELEMENTOS): cada elemento abre su propia ventana con los renglones que selecciona su sentencia; un procedimiento solo ejecuta la suya.
     ''' </summary>
     Public Class CLS_eBookElement
-        Private Shared Ventana As Form
-
         Public Sub ExecuteSubSet(OptionTypeId As Integer, SessionId As Integer, Modal As Boolean)
             Mostrar(OptionTypeId, New SqlParameter("@SessionId", SessionId))
         End Sub
@@ -63,10 +61,8 @@ Namespace eBook
 
         Private Sub Mostrar(OptionTypeId As Integer, ParamArray Parametros As SqlParameter())
             Dim Elemento = Definicion(OptionTypeId)
-            If Ventana Is Nothing OrElse Ventana.IsDisposed Then
-                Ventana = New Form With {.Width = 800, .Height = 500}
-                Ventana.Controls.Add(New DataGridView With {.Dock = DockStyle.Fill, .ReadOnly = True})
-            End If
+            Dim Ventana As New Form With {.Width = 800, .Height = 500}
+            Ventana.Controls.Add(New DataGridView With {.Dock = DockStyle.Fill, .ReadOnly = True})
             Ventana.Text = Elemento("Nombre").ToString
             CType(Ventana.Controls(0), DataGridView).DataSource = SqlHelper.ExecuteDatatable(Elemento("Sentencia").ToString, LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString, Parametros)
             Ventana.Show()

@@ -13,7 +13,10 @@ Namespace eBook.Forms
         Protected Overrides Sub OnLoad(e As EventArgs)
             Text = "Procesos"
             Dim grpGeneral As New GroupBox With {.Text = "Información general", .Dock = DockStyle.Top, .Height = 45, .Visible = ShowGeneralInfoGroup}
-            grpGeneral.Controls.Add(New Label With {.Dock = DockStyle.Fill, .Text = String.Format("Programa: {0}   Sección: {1}   Registro: {2}", ProcessInfo.ProgramName, ProcessInfo.ProgramSectionName, ProcessInfo.IdConfiguracion)})
+            Dim lblGeneral As New Label With {.Dock = DockStyle.Fill, .Text = String.Format("Programa: {0}   Sección: {1}   Registro: {2}", ProcessInfo.ProgramName, ProcessInfo.ProgramSectionName, ProcessInfo.IdConfiguracion)}
+            grpGeneral.Controls.Add(lblGeneral)
+            ' La ventana se ensancha hasta que la línea de información se ve completa.
+            Width = Math.Max(Width, lblGeneral.PreferredWidth + Width - ClientSize.Width + 20)
             Dim btnEjecutar As New Button With {.Text = "Ejecutar", .Dock = DockStyle.Bottom}
             AddHandler btnEjecutar.Click, AddressOf Ejecutar
             Controls.AddRange(New Control() {lstBotones, grpGeneral, btnEjecutar})
