@@ -448,11 +448,11 @@ namespace LORVAVEX.MINETRA.xBook
         {
             try
             {
-                string[] p = Parametros(sender);
-                double? horas = Horas(Book, p[0], p[1]);
+                string[] parametros = Parametros(sender);
+                double? horas = Horas(Book, parametros[0], parametros[1]);
                 if (horas == null)
                     return false;
-                Escribe(Book, p[2], horas.Value.ToString("0.##"));
+                Escribe(Book, parametros[2], horas.Value.ToString("0.##"));
                 return true;
             }
             catch (Exception ex)
@@ -469,15 +469,15 @@ namespace LORVAVEX.MINETRA.xBook
         {
             try
             {
-                string[] p = Parametros(sender);
-                string clave = Valor(Book, p[0]);
+                string[] parametros = Parametros(sender);
+                string clave = Valor(Book, parametros[0]);
                 CLS_ProductInfo salon = new CLS_ProductDAO().GetEntityObject(clave);
                 if (salon == null)
                 {
                     MessageBox.Show(String.Format("El salón {0} no está en el catálogo de productos.", clave));
                     return false;
                 }
-                Escribe(Book, p[2], (salon.Price * Numero(Book, p[1])).ToString("0.00"));
+                Escribe(Book, parametros[2], (salon.Price * Numero(Book, parametros[1])).ToString("0.00"));
                 return true;
             }
             catch (Exception ex)
@@ -494,11 +494,11 @@ namespace LORVAVEX.MINETRA.xBook
         {
             try
             {
-                string[] p = Parametros(sender);
-                double? horas = Horas(Book, p[0], p[1]);
+                string[] parametros = Parametros(sender);
+                double? horas = Horas(Book, parametros[0], parametros[1]);
                 if (horas == null)
                     return false;
-                Escribe(Book, p[3], ((decimal)horas.Value * Numero(Book, p[2])).ToString("0.00"));
+                Escribe(Book, parametros[3], ((decimal)horas.Value * Numero(Book, parametros[2])).ToString("0.00"));
                 return true;
             }
             catch (Exception ex)
@@ -556,11 +556,11 @@ namespace LORVAVEX.MINETRA.xBook
         {
             try
             {
-                string[] p = Parametros(sender);
+                string[] parametros = Parametros(sender);
                 decimal total = 0;
-                for (int i = 0; i < p.Length - 1; i++)
-                    total += Numero(Book, p[i]);
-                Escribe(Book, p[p.Length - 1], total.ToString("0.00"));
+                for (int indice = 0; indice < parametros.Length - 1; indice++)
+                    total += Numero(Book, parametros[indice]);
+                Escribe(Book, parametros[parametros.Length - 1], total.ToString("0.00"));
                 return true;
             }
             catch (Exception ex)
@@ -623,11 +623,21 @@ namespace LORVAVEX.MINETRA.xBook
         {
             try
             {
-                string[] p = Parametros(sender);
-                decimal total = Math.Round(Numero(Book, p[0]), 2, MidpointRounding.AwayFromZero);
+                string[] parametros = Parametros(sender);
+                decimal total = Math.Round(Numero(Book, parametros[0]), 2, MidpointRounding.AwayFromZero);
                 long pesos = (long)Math.Truncate(total);
                 string letras = Un(Letras(pesos));
-                Escribe(Book, p[1], String.Format("{0} {1}{2} {3:00}/100 M.N.", letras, letras.EndsWith("MILLON") || letras.EndsWith("MILLONES") ? "DE " : "", pesos == 1 ? "PESO" : "PESOS", (total - pesos) * 100));
+                string preposicion = "";
+                if (letras.EndsWith("MILLON") || letras.EndsWith("MILLONES"))
+                {
+                    preposicion = "DE ";
+                }
+                string moneda = "PESOS";
+                if (pesos == 1)
+                {
+                    moneda = "PESO";
+                }
+                Escribe(Book, parametros[1], String.Format("{0} {1}{2} {3:00}/100 M.N.", letras, preposicion, moneda, (total - pesos) * 100));
                 return true;
             }
             catch (Exception ex)
@@ -644,8 +654,8 @@ namespace LORVAVEX.MINETRA.xBook
         {
             try
             {
-                string[] p = Parametros(sender);
-                Escribe(Book, p[1], Letras((long)Math.Truncate(Numero(Book, p[0]))));
+                string[] parametros = Parametros(sender);
+                Escribe(Book, parametros[1], Letras((long)Math.Truncate(Numero(Book, parametros[0]))));
                 return true;
             }
             catch (Exception ex)
@@ -662,8 +672,8 @@ namespace LORVAVEX.MINETRA.xBook
         {
             try
             {
-                string[] p = Parametros(sender);
-                DataRow prefactura = Renglon(Book, p[0], p[1]);
+                string[] parametros = Parametros(sender);
+                DataRow prefactura = Renglon(Book, parametros[0], parametros[1]);
                 if (prefactura == null)
                     return false;
                 Copia(Book, prefactura, "Pais", "Estado");
@@ -683,9 +693,15 @@ namespace LORVAVEX.MINETRA.xBook
         {
             try
             {
-                string[] p = Parametros(sender);
-                string cuenta = Valor(Book, p[0]);
-                Escribe(Book, p[1], cuenta == "" ? "" : Lista(new CLS_CuentaContableBAL().GetCuentasContablesExt("CveCtaMayor", cuenta), "CveCtaContable"));
+                string[] parametros = Parametros(sender);
+                string cuenta = Valor(Book, parametros[0]);
+                string cuentas = "";
+                if (cuenta != "")
+                {
+                    DataTable tablaCuentas = new CLS_CuentaContableBAL().GetCuentasContablesExt("CveCtaMayor", cuenta);
+                    cuentas = Lista(tablaCuentas, "CveCtaContable");
+                }
+                Escribe(Book, parametros[1], cuentas);
                 return true;
             }
             catch (Exception ex)
@@ -702,11 +718,11 @@ namespace LORVAVEX.MINETRA.xBook
         {
             try
             {
-                string[] p = Parametros(sender);
-                DataRow orden = Renglon(Book, p[0], p[1]);
+                string[] parametros = Parametros(sender);
+                DataRow orden = Renglon(Book, parametros[0], parametros[1]);
                 if (orden == null)
                     return false;
-                Escribe(Book, p[2], orden["Descripcion"].ToString().Trim());
+                Escribe(Book, parametros[2], orden["Descripcion"].ToString().Trim());
                 return true;
             }
             catch (Exception ex)
@@ -723,12 +739,12 @@ namespace LORVAVEX.MINETRA.xBook
         {
             try
             {
-                string[] p = Parametros(sender);
-                string cliente = Valor(Book, p[1]);
-                DataTable facturas = new BackEndGeneric(FwGlobals.g_objAppManager).GetCatalogData(p[0], p[1] + " = @Cliente", new SqlParameter("@Cliente", cliente));
+                string[] parametros = Parametros(sender);
+                string cliente = Valor(Book, parametros[1]);
+                DataTable facturas = new BackEndGeneric(FwGlobals.g_objAppManager).GetCatalogData(parametros[0], parametros[1] + " = @Cliente", new SqlParameter("@Cliente", cliente));
                 if (facturas.Rows.Count == 0)
                     MessageBox.Show(String.Format("El cliente {0} no tiene facturas.", cliente));
-                Escribe(Book, p[2], Lista(facturas, "NUM_DOC"));
+                Escribe(Book, parametros[2], Lista(facturas, "NUM_DOC"));
                 return true;
             }
             catch (Exception ex)
@@ -745,16 +761,21 @@ namespace LORVAVEX.MINETRA.xBook
         {
             try
             {
-                string[] p = Parametros(sender);
-                if (Valor(Book, p[1]) != "")
+                string[] parametros = Parametros(sender);
+                if (Valor(Book, parametros[1]) != "")
                     return true;
-                object ultima = SQLFunctions.GetLastAssignedKey(Functions.GetHeaderTableName(p[0], Mod_Global.gConfig.SystemConnectionString), p[1], "num_doc > 0", Mod_Global.gConfig.SystemConnectionString);
+                object ultima = SQLFunctions.GetLastAssignedKey(Functions.GetHeaderTableName(parametros[0], Mod_Global.gConfig.SystemConnectionString), parametros[1], "num_doc > 0", Mod_Global.gConfig.SystemConnectionString);
                 if (ultima == null)
                 {
-                    MessageBox.Show(String.Format("No pude leer la última matrícula del book {0}.", p[0]));
+                    MessageBox.Show(String.Format("No pude leer la última matrícula del book {0}.", parametros[0]));
                     return false;
                 }
-                Escribe(Book, p[1], (ultima == DBNull.Value ? 1 : Convert.ToInt64(ultima) + 1).ToString());
+                long matriculaSiguiente = 1;
+                if (ultima != DBNull.Value)
+                {
+                    matriculaSiguiente = Convert.ToInt64(ultima) + 1;
+                }
+                Escribe(Book, parametros[1], matriculaSiguiente.ToString());
                 return true;
             }
             catch (Exception ex)
@@ -771,8 +792,8 @@ namespace LORVAVEX.MINETRA.xBook
         {
             try
             {
-                string[] p = Parametros(sender);
-                return Renglon(Book, p[0], p[1]) != null;
+                string[] parametros = Parametros(sender);
+                return Renglon(Book, parametros[0], parametros[1]) != null;
             }
             catch (Exception ex)
             {
@@ -788,15 +809,15 @@ namespace LORVAVEX.MINETRA.xBook
         {
             try
             {
-                string[] p = Parametros(sender);
-                string cuenta = Valor(Book, p[0]);
+                string[] parametros = Parametros(sender);
+                string cuenta = Valor(Book, parametros[0]);
                 CLS_CuentaContableInfo info = new CLS_CuentaContableBAL().GetCuentaInfo(cuenta);
                 if (info == null)
                 {
                     MessageBox.Show(String.Format("La cuenta {0} no existe en el catálogo de cuentas.", cuenta));
                     return false;
                 }
-                Escribe(Book, p[1], info.Categoria);
+                Escribe(Book, parametros[1], info.Categoria);
                 return true;
             }
             catch (Exception ex)
@@ -813,11 +834,11 @@ namespace LORVAVEX.MINETRA.xBook
         {
             try
             {
-                string[] p = Parametros(sender);
+                string[] parametros = Parametros(sender);
                 string clave = "";
-                for (int i = 0; i < p.Length - 1; i++)
-                    clave += Valor(Book, p[i]).ToUpper();
-                Escribe(Book, p[p.Length - 1], clave);
+                for (int indice = 0; indice < parametros.Length - 1; indice++)
+                    clave += Valor(Book, parametros[indice]).ToUpper();
+                Escribe(Book, parametros[parametros.Length - 1], clave);
                 return true;
             }
             catch (Exception ex)
@@ -834,11 +855,12 @@ namespace LORVAVEX.MINETRA.xBook
         {
             try
             {
-                string[] p = Parametros(sender);
-                string folio = Valor(Book, p[1]);
+                string[] parametros = Parametros(sender);
+                string folio = Valor(Book, parametros[1]);
                 string texto = String.Format("Pagos aplicados a la factura {0}:", folio);
                 decimal suma = 0;
-                foreach (DataRow pago in new BackEndGeneric(FwGlobals.g_objAppManager).GetCatalogData(p[0], p[1] + " = @Folio", new SqlParameter("@Folio", folio)).Rows)
+                DataTable pagos = new BackEndGeneric(FwGlobals.g_objAppManager).GetCatalogData(parametros[0], parametros[1] + " = @Folio", new SqlParameter("@Folio", folio));
+                foreach (DataRow pago in pagos.Rows)
                 {
                     texto += String.Format("\n{0:d}   {1:N2}", pago["Fecha"], pago["Importe"]);
                     suma += Convert.ToDecimal(pago["Importe"]);
@@ -860,8 +882,8 @@ namespace LORVAVEX.MINETRA.xBook
         {
             try
             {
-                string[] p = Parametros(sender);
-                return PrecioDeLista(Book, Valor(Book, p[0]), Valor(Book, p[1]), p[2]);
+                string[] parametros = Parametros(sender);
+                return PrecioDeLista(Book, Valor(Book, parametros[0]), Valor(Book, parametros[1]), parametros[2]);
             }
             catch (Exception ex)
             {
@@ -877,9 +899,11 @@ namespace LORVAVEX.MINETRA.xBook
         {
             try
             {
-                string[] p = Parametros(sender);
-                DataRow poliza = Renglon(Book, p[0], p[1]);
-                return poliza != null && PrecioDeLista(Book, Valor(Book, p[2]), poliza["ListaDePrecio"].ToString(), p[3]);
+                string[] parametros = Parametros(sender);
+                DataRow poliza = Renglon(Book, parametros[0], parametros[1]);
+                if (poliza == null)
+                    return false;
+                return PrecioDeLista(Book, Valor(Book, parametros[2]), poliza["ListaDePrecio"].ToString(), parametros[3]);
             }
             catch (Exception ex)
             {
@@ -895,9 +919,11 @@ namespace LORVAVEX.MINETRA.xBook
         {
             try
             {
-                string[] p = Parametros(sender);
-                string titular = Valor(Book, p[1]), dependiente = Valor(Book, p[2]);
-                if (new BackEndGeneric(FwGlobals.g_objAppManager).GetCatalogData(p[0], p[1] + " = @Titular and " + p[2] + " = @Dependiente", new SqlParameter("@Titular", titular), new SqlParameter("@Dependiente", dependiente)).Rows.Count == 0)
+                string[] parametros = Parametros(sender);
+                string titular = Valor(Book, parametros[1]);
+                string dependiente = Valor(Book, parametros[2]);
+                DataTable beneficiarios = new BackEndGeneric(FwGlobals.g_objAppManager).GetCatalogData(parametros[0], parametros[1] + " = @Titular and " + parametros[2] + " = @Dependiente", new SqlParameter("@Titular", titular), new SqlParameter("@Dependiente", dependiente));
+                if (beneficiarios.Rows.Count == 0)
                 {
                     MessageBox.Show(String.Format("{0} no está registrado como dependiente de {1}.", dependiente, titular));
                     return false;
@@ -918,12 +944,12 @@ namespace LORVAVEX.MINETRA.xBook
         {
             try
             {
-                string[] p = Parametros(sender);
-                DateTime nacimiento = DateTime.Parse(Valor(Book, p[0]));
+                string[] parametros = Parametros(sender);
+                DateTime nacimiento = DateTime.Parse(Valor(Book, parametros[0]));
                 int edad = DateTime.Today.Year - nacimiento.Year;
                 if (nacimiento.Date > DateTime.Today.AddYears(-edad))
                     edad--;
-                Escribe(Book, p[1], edad.ToString());
+                Escribe(Book, parametros[1], edad.ToString());
                 return true;
             }
             catch (Exception ex)
@@ -940,15 +966,20 @@ namespace LORVAVEX.MINETRA.xBook
         {
             try
             {
-                string[] p = Parametros(sender);
-                string archivo = Valor(Book, p[0]);
-                XAttribute autorizacion = File.Exists(archivo) ? XDocument.Load(archivo).Descendants().Attributes("NumAutorizacion").FirstOrDefault() : null;
+                string[] parametros = Parametros(sender);
+                string archivo = Valor(Book, parametros[0]);
+                XAttribute autorizacion = null;
+                if (File.Exists(archivo))
+                {
+                    XDocument documentoXML = XDocument.Load(archivo);
+                    autorizacion = documentoXML.Descendants().Attributes("NumAutorizacion").FirstOrDefault();
+                }
                 if (autorizacion == null)
                 {
                     MessageBox.Show(String.Format("El archivo {0} no existe o no tiene el atributo NumAutorizacion.", archivo));
                     return false;
                 }
-                Escribe(Book, p[1], autorizacion.Value);
+                Escribe(Book, parametros[1], autorizacion.Value);
                 return true;
             }
             catch (Exception ex)
@@ -965,11 +996,11 @@ namespace LORVAVEX.MINETRA.xBook
         {
             try
             {
-                string[] p = Parametros(sender);
-                DataRow poliza = Renglon(Book, p[0], p[1]);
+                string[] parametros = Parametros(sender);
+                DataRow poliza = Renglon(Book, parametros[0], parametros[1]);
                 if (poliza == null)
                     return false;
-                Escribe(Book, p[2], poliza["ListaDePrecio"].ToString());
+                Escribe(Book, parametros[2], poliza["ListaDePrecio"].ToString());
                 return true;
             }
             catch (Exception ex)
@@ -986,11 +1017,11 @@ namespace LORVAVEX.MINETRA.xBook
         {
             try
             {
-                string[] p = Parametros(sender);
-                DataRow poliza = Renglon(Book, p[0], p[1]);
+                string[] parametros = Parametros(sender);
+                DataRow poliza = Renglon(Book, parametros[0], parametros[1]);
                 if (poliza == null)
                     return false;
-                new CLS_eBookElement().ExecuteBook(new CLS_Book().GetId(p[0]), new Hashtable { { "NUM_DOC", poliza["NUM_DOC"] } });
+                new CLS_eBookElement().ExecuteBook(new CLS_Book().GetId(parametros[0]), new Hashtable { { "NUM_DOC", poliza["NUM_DOC"] } });
                 return true;
             }
             catch (Exception ex)
@@ -1007,8 +1038,8 @@ namespace LORVAVEX.MINETRA.xBook
         {
             try
             {
-                string[] p = Parametros(sender);
-                DataRow factura = Renglon(Book, p[0], p[1]);
+                string[] parametros = Parametros(sender);
+                DataRow factura = Renglon(Book, parametros[0], parametros[1]);
                 if (factura == null)
                     return false;
                 Copia(Book, factura, "RFC", "Total", "UUID", "Fecha");
@@ -1028,14 +1059,14 @@ namespace LORVAVEX.MINETRA.xBook
         {
             try
             {
-                string[] p = Parametros(sender);
-                string secuencial = Valor(Book, p[2]);
-                if (!Regex.IsMatch(Valor(Book, p[0]), "^[0-9]{3}$") || !Regex.IsMatch(Valor(Book, p[1]), "^[0-9]{3}$") || !Regex.IsMatch(secuencial, "^[0-9]{1,9}$"))
+                string[] parametros = Parametros(sender);
+                string secuencial = Valor(Book, parametros[2]);
+                if (!Regex.IsMatch(Valor(Book, parametros[0]), "^[0-9]{3}$") || !Regex.IsMatch(Valor(Book, parametros[1]), "^[0-9]{3}$") || !Regex.IsMatch(secuencial, "^[0-9]{1,9}$"))
                 {
                     MessageBox.Show("El número de la factura manual no es válido: establecimiento y punto de emisión de 3 dígitos, secuencial de hasta 9 dígitos.");
                     return false;
                 }
-                Escribe(Book, p[2], secuencial.PadLeft(9, '0'));
+                Escribe(Book, parametros[2], secuencial.PadLeft(9, '0'));
                 return true;
             }
             catch (Exception ex)
@@ -1052,16 +1083,17 @@ namespace LORVAVEX.MINETRA.xBook
         {
             try
             {
-                string[] p = Parametros(sender);
-                string tipo = Valor(Book, p[0]).ToUpper(), renta = "FIJA";
-                for (int i = 1; i < p.Length; i++)
+                string[] parametros = Parametros(sender);
+                string tipo = Valor(Book, parametros[0]).ToUpper();
+                string renta = "FIJA";
+                for (int indice = 1; indice < parametros.Length; indice++)
                 {
-                    if (p[i] == "|")
+                    if (parametros[indice] == "|")
                     {
                         renta = "VARIABLE";
                         continue;
                     }
-                    string Campo = p[i];
+                    string Campo = parametros[indice];
                     bool Habilitar = tipo == renta;
                     Book.objDocumentUI.EnableField(ref Campo, ref Habilitar);
                 }
@@ -1081,8 +1113,8 @@ namespace LORVAVEX.MINETRA.xBook
         {
             try
             {
-                string[] p = Parametros(sender);
-                Escribe(Book, p[3], (Numero(Book, p[0]) * Numero(Book, p[1]) / 100 * Numero(Book, p[2]) / 360).ToString("0.00"));
+                string[] parametros = Parametros(sender);
+                Escribe(Book, parametros[3], (Numero(Book, parametros[0]) * Numero(Book, parametros[1]) / 100 * Numero(Book, parametros[2]) / 360).ToString("0.00"));
                 return true;
             }
             catch (Exception ex)
@@ -1100,7 +1132,15 @@ namespace LORVAVEX.MINETRA.xBook
             try
             {
                 string campo = sender.Field.FunctionInParameters;
-                Book.BookHeaderXtraUserControlPrincipal.objDocumentUI.RawFieldsHeader[String.IsNullOrWhiteSpace(campo) ? "CveCtaContable" : campo.Trim()].Focus();
+                if (String.IsNullOrWhiteSpace(campo))
+                {
+                    campo = "CveCtaContable";
+                }
+                else
+                {
+                    campo = campo.Trim();
+                }
+                Book.BookHeaderXtraUserControlPrincipal.objDocumentUI.RawFieldsHeader[campo].Focus();
                 return true;
             }
             catch (Exception ex)
@@ -1115,9 +1155,12 @@ namespace LORVAVEX.MINETRA.xBook
         /// </summary>
         private static string[] Parametros(dynamic sender)
         {
-            return ((string)sender.Field.FunctionInParameters).Split(';').Select(p => p.Trim()).ToArray();
+            return ((string)sender.Field.FunctionInParameters).Split(';').Select(parametro => parametro.Trim()).ToArray();
         }
 
+        /// <summary>
+        /// El valor del campo del encabezado, sin espacios a los lados.
+        /// </summary>
         private static string Valor(dynamic Book, string campo)
         {
             return Book.BookHeaderXtraUserControlPrincipal.objDocumentUI.GetFieldValue(campo).ToString().Trim();
@@ -1129,9 +1172,16 @@ namespace LORVAVEX.MINETRA.xBook
         private static decimal Numero(dynamic Book, string campo)
         {
             string valor = Valor(Book, campo);
-            return valor == "" ? 0 : decimal.Parse(valor);
+            if (valor == "")
+            {
+                return 0;
+            }
+            return decimal.Parse(valor);
         }
 
+        /// <summary>
+        /// Escribe el valor en el campo del encabezado.
+        /// </summary>
         private static void Escribe(dynamic Book, string campo, string valor)
         {
             Book.BookHeaderXtraUserControlPrincipal.objDocumentUI.WriteinHeaderField(campo, ref valor);
@@ -1151,7 +1201,7 @@ namespace LORVAVEX.MINETRA.xBook
         /// </summary>
         private static string Lista(DataTable tabla, string columna)
         {
-            return String.Join(",", tabla.Rows.Cast<DataRow>().Select(r => r[columna].ToString().Trim()));
+            return String.Join(",", tabla.Rows.Cast<DataRow>().Select(renglon => renglon[columna].ToString().Trim()));
         }
 
         /// <summary>
@@ -1161,7 +1211,12 @@ namespace LORVAVEX.MINETRA.xBook
         {
             string valor = Valor(Book, campoFolio);
             int folio;
-            DataRow renglon = int.TryParse(valor, out folio) ? new BackEndGeneric(FwGlobals.g_objAppManager).GetCatalogData(libro, "NUM_DOC = @Folio", new SqlParameter("@Folio", folio)).Rows.Cast<DataRow>().FirstOrDefault() : null;
+            DataRow renglon = null;
+            if (int.TryParse(valor, out folio))
+            {
+                DataTable documentos = new BackEndGeneric(FwGlobals.g_objAppManager).GetCatalogData(libro, "NUM_DOC = @Folio", new SqlParameter("@Folio", folio));
+                renglon = documentos.Rows.Cast<DataRow>().FirstOrDefault();
+            }
             if (renglon == null)
                 MessageBox.Show(String.Format("No existe el documento {0} en el book {1}.", valor, libro));
             return renglon;
@@ -1172,8 +1227,10 @@ namespace LORVAVEX.MINETRA.xBook
         /// </summary>
         private static double? Horas(dynamic Book, string inicio, string fin)
         {
-            string valorInicio = Valor(Book, inicio), valorFin = Valor(Book, fin);
-            DateTime desde, hasta;
+            string valorInicio = Valor(Book, inicio);
+            string valorFin = Valor(Book, fin);
+            DateTime desde;
+            DateTime hasta;
             if (!DateTime.TryParse(valorInicio, out desde) || !DateTime.TryParse(valorFin, out hasta))
             {
                 MessageBox.Show("Falta la fecha de inicio o la de fin del evento.");
@@ -1193,39 +1250,105 @@ namespace LORVAVEX.MINETRA.xBook
         private static bool PrecioDeLista(dynamic Book, string clave, string lista, string campoPrecio)
         {
             CLS_ProductInfo producto = new CLS_ProductDAO().GetEntityObject(clave);
-            int n;
-            if (producto == null || !int.TryParse(lista, out n) || n < 1 || n > 4)
+            int numeroLista;
+            if (producto == null || !int.TryParse(lista, out numeroLista) || numeroLista < 1 || numeroLista > 4)
             {
                 MessageBox.Show(String.Format("El producto {0} no está en el catálogo o la lista de precios {1} no existe (1 a 4).", clave, lista));
                 return false;
             }
-            Escribe(Book, campoPrecio, new[] { producto.Price, producto.Price2, producto.Price3, producto.Price4 }[n - 1].ToString("0.00"));
+            decimal precio = 0;
+            switch (numeroLista)
+            {
+                case 1:
+                    precio = producto.Price;
+                    break;
+                case 2:
+                    precio = producto.Price2;
+                    break;
+                case 3:
+                    precio = producto.Price3;
+                    break;
+                case 4:
+                    precio = producto.Price4;
+                    break;
+            }
+            Escribe(Book, campoPrecio, precio.ToString("0.00"));
             return true;
         }
 
+        /// <summary>
+        /// Los números de 0 a 29 en letras.
+        /// </summary>
         private static readonly string[] Unidades = "CERO,UNO,DOS,TRES,CUATRO,CINCO,SEIS,SIETE,OCHO,NUEVE,DIEZ,ONCE,DOCE,TRECE,CATORCE,QUINCE,DIECISEIS,DIECISIETE,DIECIOCHO,DIECINUEVE,VEINTE,VEINTIUNO,VEINTIDOS,VEINTITRES,VEINTICUATRO,VEINTICINCO,VEINTISEIS,VEINTISIETE,VEINTIOCHO,VEINTINUEVE".Split(',');
+        /// <summary>
+        /// Las decenas de 30 a 90 en letras, por la cifra de las decenas.
+        /// </summary>
         private static readonly string[] Decenas = ",,,TREINTA,CUARENTA,CINCUENTA,SESENTA,SETENTA,OCHENTA,NOVENTA".Split(',');
+        /// <summary>
+        /// Las centenas de 100 a 900 en letras, por la cifra de las centenas.
+        /// </summary>
         private static readonly string[] Centenas = ",CIENTO,DOSCIENTOS,TRESCIENTOS,CUATROCIENTOS,QUINIENTOS,SEISCIENTOS,SETECIENTOS,OCHOCIENTOS,NOVECIENTOS".Split(',');
 
         /// <summary>
         /// El número en letras, en mayúsculas (1521: MIL QUINIENTOS VEINTIUNO).
         /// </summary>
-        private static string Letras(long n)
+        private static string Letras(long numero)
         {
-            if (n >= 1000000)
-                return (n < 2000000 ? "UN MILLON" : Un(Letras(n / 1000000)) + " MILLONES") + Resto(n % 1000000);
-            if (n >= 1000)
-                return (n < 2000 ? "MIL" : Un(Letras(n / 1000)) + " MIL") + Resto(n % 1000);
-            if (n >= 100)
-                return n == 100 ? "CIEN" : Centenas[n / 100] + Resto(n % 100);
-            if (n >= 30)
-                return Decenas[n / 10] + (n % 10 > 0 ? " Y " + Unidades[n % 10] : "");
-            return Unidades[n];
+            string letras = "";
+            if (numero >= 1000000)
+            {
+                if (numero < 2000000)
+                {
+                    letras = "UN MILLON";
+                }
+                else
+                {
+                    letras = Un(Letras(numero / 1000000)) + " MILLONES";
+                }
+                return letras + Resto(numero % 1000000);
+            }
+            if (numero >= 1000)
+            {
+                if (numero < 2000)
+                {
+                    letras = "MIL";
+                }
+                else
+                {
+                    letras = Un(Letras(numero / 1000)) + " MIL";
+                }
+                return letras + Resto(numero % 1000);
+            }
+            if (numero >= 100)
+            {
+                if (numero == 100)
+                {
+                    return "CIEN";
+                }
+                return Centenas[numero / 100] + Resto(numero % 100);
+            }
+            if (numero >= 30)
+            {
+                letras = Decenas[numero / 10];
+                if (numero % 10 > 0)
+                {
+                    letras = letras + " Y " + Unidades[numero % 10];
+                }
+                return letras;
+            }
+            return Unidades[numero];
         }
 
-        private static string Resto(long n)
+        /// <summary>
+        /// Lo que sigue a los millones, los miles o las centenas: un espacio y el resto en letras; nada cuando es 0.
+        /// </summary>
+        private static string Resto(long numero)
         {
-            return n > 0 ? " " + Letras(n) : "";
+            if (numero > 0)
+            {
+                return " " + Letras(numero);
+            }
+            return "";
         }
 
         /// <summary>
@@ -1233,7 +1356,11 @@ namespace LORVAVEX.MINETRA.xBook
         /// </summary>
         private static string Un(string letras)
         {
-            return letras.EndsWith("UNO") ? letras.Substring(0, letras.Length - 1) : letras;
+            if (letras.EndsWith("UNO"))
+            {
+                return letras.Substring(0, letras.Length - 1);
+            }
+            return letras;
         }
     }
 }
