@@ -1276,17 +1276,8 @@ namespace LORVAVEX.MINETRA.xBook
             return true;
         }
 
-        /// <summary>
-        /// Los números de 0 a 29 en letras.
-        /// </summary>
         private static readonly string[] Unidades = "CERO,UNO,DOS,TRES,CUATRO,CINCO,SEIS,SIETE,OCHO,NUEVE,DIEZ,ONCE,DOCE,TRECE,CATORCE,QUINCE,DIECISEIS,DIECISIETE,DIECIOCHO,DIECINUEVE,VEINTE,VEINTIUNO,VEINTIDOS,VEINTITRES,VEINTICUATRO,VEINTICINCO,VEINTISEIS,VEINTISIETE,VEINTIOCHO,VEINTINUEVE".Split(',');
-        /// <summary>
-        /// Las decenas de 30 a 90 en letras, por la cifra de las decenas.
-        /// </summary>
         private static readonly string[] Decenas = ",,,TREINTA,CUARENTA,CINCUENTA,SESENTA,SETENTA,OCHENTA,NOVENTA".Split(',');
-        /// <summary>
-        /// Las centenas de 100 a 900 en letras, por la cifra de las centenas.
-        /// </summary>
         private static readonly string[] Centenas = ",CIENTO,DOSCIENTOS,TRESCIENTOS,CUATROCIENTOS,QUINIENTOS,SEISCIENTOS,SETECIENTOS,OCHOCIENTOS,NOVECIENTOS".Split(',');
 
         /// <summary>
