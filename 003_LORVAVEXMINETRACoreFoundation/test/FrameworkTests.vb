@@ -86,10 +86,20 @@ Public Class FrameworkTests
     End Sub
 
     <Fact> Sub BookYPlantillaInexistentes()
-        Assert.Null(New CLS_Book().GetBook("NoExiste"))
+        Assert.Equal(0, New CLS_Book().GetBook("NoExiste").Id)
         Dim Template As New CLS_Template("NoExiste")
         Assert.Equal(0, Template.Id)
         Assert.Empty(Template.Fields)
+        ' En un catálogo propio sin eSupplier registrado no se crea la ayuda de proveedores.
+        Dim Config = [GLOBAL].CONFIG, Other = Cs.Replace("T003", "T003S")
+        [GLOBAL].CONFIG = New CLS_ConfigInfo With {.SystemConnectionString = Other}
+        Try
+            SqlHelper.ExecuteNonQuery("delete from dbBLOQUES where des_bloq = 'eSupplier'", Other)
+            Assert.Equal(0, CLS_SupplierBAL.GetSupplierHelpConfiguration())
+            Assert.Equal(0, SqlHelper.ExecuteScalar("select count(*) from dbTAB_EST where Description = 'AYUDA-PROVEEDORES'", Other))
+        Finally
+            [GLOBAL].CONFIG = Config
+        End Try
     End Sub
 
     <Fact> Sub UltimaClaveSinTablaEsNothing()

@@ -12,12 +12,12 @@ Namespace eBook.BusinessLayer
         End Sub
 
         ''' <summary>
-        ''' Regresa la configuración del book por su nombre, o Nothing cuando no está registrado.
+        ''' Regresa la configuración del book por su nombre, o una vacía (Id 0, TemplateId 0) cuando no está registrado.
         ''' </summary>
         Public Function GetBook(ByVal BookName As String) As CLS_BookInfo
             Try
                 Dim DATA = SqlHelper.ExecuteDatatable("select * from dbBLOQUES where des_bloq = @des_bloq", Me.ConnectionString, New SqlParameter("@des_bloq", BookName))
-                If DATA.Rows.Count = 0 Then Return Nothing
+                If DATA.Rows.Count = 0 Then Return New CLS_BookInfo
                 Dim Row = DATA.Rows(0)
                 Return New CLS_BookInfo With {.Id = Row("cve_bloq"), .Name = Row("des_bloq").ToString.Trim, .HeaderTableName = Row("tab_enc").ToString.Trim,
                     .ActualFolio = Row("folio"), .TemplateId = If(IsDBNull(Row("cve_plantilla")), 0, Row("cve_plantilla"))}
@@ -30,8 +30,7 @@ Namespace eBook.BusinessLayer
         ''' Regresa el Id del book, o 0 cuando no está registrado.
         ''' </summary>
         Public Function GetId(ByVal BookName As String) As Integer
-            Dim Book = GetBook(BookName)
-            Return If(Book Is Nothing, 0, Book.Id)
+            Return GetBook(BookName).Id
         End Function
 
         ''' <summary>

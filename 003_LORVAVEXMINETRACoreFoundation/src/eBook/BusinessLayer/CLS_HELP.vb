@@ -15,7 +15,7 @@ Namespace eBook.BusinessLayer
         ''' </summary>
         Friend Shared Function GetOrCreate(ByVal BookName As String, ByVal Description As String, ByVal Field1 As String, ByVal Header1 As String, Optional ByVal Field2 As String = Nothing, Optional ByVal Header2 As String = Nothing) As Integer
             Dim Book = New CLS_Book().GetBook(BookName)
-            If Book Is Nothing Then Return 0
+            If Book.Id = 0 Then Return 0
             Dim HelpBAL As New CLS_HELP
             Dim Helps = HelpBAL.FindBy(New CLS_TabEstInfo With {.Description = Description})
             If Helps.Count > 0 Then Return Helps(0).Id

@@ -29,7 +29,7 @@ Namespace eBook.DataLayer
         ''' </summary>
         Public Function GetBindingId(ByVal BookName As String, ByVal FieldName As String, ByVal BindingField As String) As Integer
             Dim Book = New BusinessLayer.CLS_Book().GetBook(BookName)
-            If Book Is Nothing OrElse Book.TemplateId = 0 Then Return 0
+            If Book.TemplateId = 0 Then Return 0
             Dim Fields = BusinessLayer.CLS_Template_Fields.FindBy(New BusinessLayer.CLS_Template_Fields With {.TemplateId = Book.TemplateId, .FieldName = FieldName, .BindingField = BindingField})
             Return If(Fields.Count > 0, Fields(0).HelpId, 0)
         End Function
