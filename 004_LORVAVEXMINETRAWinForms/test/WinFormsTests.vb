@@ -21,7 +21,7 @@ Public Class Complemento
         Recibido = Parametros
         Select Case Parametros.Split(" "c)(2)
             Case "vacio" : Return " "
-            Case "si" : Return True
+            Case "si", "RESP" : Return True
             Case "no" : Return False
             Case "ok" : Return New CLS_ServerZeroClient.Response With {.OK = True}
             Case "ko" : Return New CLS_ServerZeroClient.Response With {.Description = " Sin saldo "}
@@ -86,6 +86,22 @@ Public Class WinFormsTests
         End Using
     End Sub
 
+    <Fact> Sub ExportaLasOpcionesDeUnMenuProfundo()
+        ' Módulo 20 (el último) con una hoja en el sexto nivel, bajo un nodo del quinto nivel con hijos.
+        [GLOBAL].CONFIG.SystemConnectionString = Cs.Replace("T004", "T004M")
+        SqlHelper.ExecuteNonQuery("DELETE FROM dbMENU WHERE ID >= 20", [GLOBAL].CONFIG.SystemConnectionString, 30)
+        For Nivel = 0 To 5
+            SqlHelper.ExecuteNonQuery("INSERT INTO dbMENU (ID, IDPADRE00, OPCION00, CLAVES00) VALUES (@Id, @Padre, @Opcion, 'ALM')", [GLOBAL].CONFIG.SystemConnectionString, 30,
+                New SqlParameter("@Id", 20 + Nivel), New SqlParameter("@Padre", If(Nivel = 0, 0, 19 + Nivel)), New SqlParameter("@Opcion", If(Nivel = 0, "Almacén", "Conteo" & Nivel)))
+        Next
+        Dim Archivo = Path.Combine(Dir, "profundo.xlsx")
+        Assert.True(New CLS_UserPermitions().Exportacion_Modulos_Opciones_Usuarios(CallBack, Archivo))
+        Using Libro As New XLWorkbook(Archivo)
+            Assert.Equal("|Almacén|Compras|", Renglon(Libro.Worksheet(1), 1).Substring(0, 17))
+            Assert.Equal("Usuarios/Menús|Conteo5|Proveedores", Renglon(Libro.Worksheet(1), 2).Substring(0, 34))
+        End Using
+    End Sub
+
     <Fact> Sub ExportaUnSoloUsuario()
         Dim Archivo = Path.Combine(Dir, "jpr.xlsx")
         Assert.True(New CLS_UserPermitions().Exportacion_Modulos_Opciones_Usuarios(CallBack, Archivo, "JPR"))
@@ -100,7 +116,7 @@ Public Class WinFormsTests
         Dim Texto = Mensaje(Sub() Resultado = New CLS_UserPermitions().Exportacion_Modulos_Opciones_Usuarios(CallBack, Path.Combine(Dir, "zzz.xlsx"), "ZZZ"))
         Assert.False(Resultado)
         Assert.Equal("Error al crear el archivo Excel: CLS_USUARIO.GetUsuaurioByIniciales_: El usuario [ZZZ] no existe.", Texto)
-        Assert.Equal({"SHOWLOADING"}, Pasos)
+        Assert.Equal({"SHOWLOADING", "HIDELOADING"}, Pasos)
     End Sub
 
     <Fact> Sub ProcessEjecutaElProgramaConSusParametros()
@@ -143,14 +159,29 @@ Public Class WinFormsTests
 
     <Fact> Sub Integrador2RechazaUnFolioNoValido()
         Dim Boton As New CLS_ButtonInfo With {.ProcessType = CLS_ButtonInfo.eType.Minetra, .MinetraOptionType = CLS_OptionTypeInfo.eMinetraElement.Integrador2, .OptionTypeId = 2}
-        Call New CLS_Process().ExecuteProcess(Boton, New Hashtable From {{"ID_REGISTRO", 0}})
+        Dim Resultado As Boolean = True
+        Assert.Equal("ExecuteProcess: El registro con el folio [0] no es válido.", Mensaje(Sub() Resultado = New CLS_Process().ExecuteProcess(Boton, New Hashtable From {{"ID_REGISTRO", 0}})))
+        Assert.False(Resultado)
         Assert.Empty(Application.OpenForms)
+    End Sub
+
+    <Theory>
+    <InlineData(CLS_OptionTypeInfo.eMinetraElement.Report, 1)>
+    <InlineData(CLS_OptionTypeInfo.eMinetraElement.Integrador, 2)>
+    <InlineData(CLS_OptionTypeInfo.eMinetraElement.Procedure, 5)>
+    <InlineData(CLS_OptionTypeInfo.eMinetraElement.TaskList, 1)>
+    <InlineData(CLS_OptionTypeInfo.eMinetraElement.Integrador2, 2)>
+    Sub MinetraSinTablaDeParametrosEjecutaElElemento(Tipo As CLS_OptionTypeInfo.eMinetraElement, Elemento As Integer)
+        Dim Boton As New CLS_ButtonInfo With {.ProcessType = CLS_ButtonInfo.eType.Minetra, .MinetraOptionType = Tipo, .OptionTypeId = Elemento, .MinetraParameters = "CLAVE=&USR"}
+        Dim Resultado As Boolean
+        Assert.Null(Mensaje(Sub() Resultado = New CLS_Process().ExecuteProcess(Boton, Nothing)))
+        Assert.True(Resultado)
     End Sub
 
     <Fact> Sub ExternalProcessLlamaAlEnsambladoConLaSesion()
         Dim SessionId = New CLS_SESS_VARS().getSessionId()
         Dim Boton As New CLS_ButtonInfo With {.ProcessType = CLS_ButtonInfo.eType.ExternalProcess, .ExeFullPath = GetType(Complemento).Assembly.Location, .ExeParameters = "&USR &PASS RESP"}
-        Call New CLS_Process().ExecuteProcess(Boton, New Hashtable From {{"RESP", "si"}, {"&SESSIONID", SessionId}})
+        Assert.Null(Mensaje(Sub() Call New CLS_Process().ExecuteProcess(Boton, New Hashtable From {{"RESP", "si"}, {"&SESSIONID", SessionId}})))
         Assert.Equal("ana secreta RESP " & SessionId, Complemento.Recibido)
         Assert.Equal("si", SqlHelper.ExecuteScalar("SELECT Valor FROM dbSESS_VARS WHERE SessionId = @Id AND Nombre = 'DLL.RESP'", Cs, New SqlParameter("@Id", SessionId)))
     End Sub

@@ -66,6 +66,8 @@ Public Class CLS_Process
 
                         execProcess.WaitForExit()
 
+                        execProcess.Dispose()
+
                     Case CoreFoundation.eBOOK.EntityObjects.InternalBooks.CLS_ButtonInfo.eType.Minetra
 
                         Dim eBookElement As New CLS_eBookElement
@@ -108,9 +110,9 @@ Public Class CLS_Process
 
                                 strParams = ProcessInfo.MinetraParameters.Trim()
 
+                                strParams = strParams.Replace("&USRNAME", LORVAVEX.PROCNASA.GLOBAL.gUsuario.Nombre)
                                 strParams = strParams.Replace("&USR", LORVAVEX.PROCNASA.GLOBAL.gUsuario.Login)
                                 strParams = strParams.Replace("&PASS", LORVAVEX.PROCNASA.GLOBAL.gUsuario.Password)
-                                strParams = strParams.Replace("&USRNAME", LORVAVEX.PROCNASA.GLOBAL.gUsuario.Nombre)
 
                                 DivideParams = strParams.Trim().Split(";")
 
@@ -122,7 +124,7 @@ Public Class CLS_Process
 
                                         For Each varx As String In ArrDivideParams
 
-                                            If Not String.IsNullOrEmpty(varx) AndAlso ParameterValues.ContainsKey(varx) Then
+                                            If Not String.IsNullOrEmpty(varx) AndAlso ParameterValues IsNot Nothing AndAlso ParameterValues.ContainsKey(varx) Then
                                                 strParams = strParams.Replace(varx, ParameterValues.Item(varx).ToString().Trim())
                                                 varx.Replace(varx, ParameterValues.Item(varx).ToString().Trim())
                                             End If
@@ -150,9 +152,11 @@ Public Class CLS_Process
 
                                 Dim folioIntegrador As Integer = 0
 
-                                For Each Str_Row As String In ParameterValues.Keys
-                                    folioIntegrador = ParameterValues.Item(Str_Row)
-                                Next
+                                If ParameterValues IsNot Nothing Then
+                                    For Each Str_Row As String In ParameterValues.Keys
+                                        folioIntegrador = ParameterValues.Item(Str_Row)
+                                    Next
+                                End If
                                 eBookElement.ExecuteIntegrador(ProcessInfo.OptionTypeId, folioIntegrador)
 
                             Case CoreFoundation.Estuder.EntityObjects.CLS_OptionTypeInfo.eMinetraElement.Procedure
@@ -189,7 +193,7 @@ Public Class CLS_Process
 
                                         For Each varx As String In arrdivideParamas
 
-                                            If Not String.IsNullOrEmpty(varx) AndAlso ParameterValues.ContainsKey(varx) Then
+                                            If Not String.IsNullOrEmpty(varx) AndAlso ParameterValues IsNot Nothing AndAlso ParameterValues.ContainsKey(varx) Then
 
                                                 SParameters = SParameters.Replace(varx, ParameterValues.Item(varx).ToString().Trim())
                                                 varx.Replace(varx, ParameterValues.Item(varx).ToString().Trim())
@@ -238,7 +242,7 @@ Public Class CLS_Process
 
                                         For Each varx As String In arrdivideParamas
 
-                                            If Not String.IsNullOrEmpty(varx) AndAlso ParameterValues.ContainsKey(varx) Then
+                                            If Not String.IsNullOrEmpty(varx) AndAlso ParameterValues IsNot Nothing AndAlso ParameterValues.ContainsKey(varx) Then
 
                                                 SParameters = SParameters.Replace(varx, ParameterValues.Item(varx).ToString().Trim())
                                                 varx.Replace(varx, ParameterValues.Item(varx).ToString().Trim())
@@ -274,20 +278,22 @@ Public Class CLS_Process
                                 Dim m_Sesionid As Integer = 0
                                 Dim flagHasRowId As Boolean = False
 
-                                For Each Str_Row As String In ParameterValues.Keys
+                                If ParameterValues IsNot Nothing Then
+                                    For Each Str_Row As String In ParameterValues.Keys
 
-                                    If Str_Row.Trim().ToUpper() = "ID_REGISTRO" Then
+                                        If Str_Row.Trim().ToUpper() = "ID_REGISTRO" Then
 
-                                        Try
-                                            flagHasRowId = True
-                                            m_Sesionid = ParameterValues.Item(Str_Row)
+                                            Try
+                                                flagHasRowId = True
+                                                m_Sesionid = ParameterValues.Item(Str_Row)
 
-                                        Catch ex As Exception
+                                            Catch ex As Exception
 
-                                        End Try
+                                            End Try
 
-                                    End If
-                                Next
+                                        End If
+                                    Next
+                                End If
 
                                 If flagHasRowId Then
 
@@ -317,8 +323,10 @@ Public Class CLS_Process
                 Throw New Exception("No se ha recibido una referencia de un objeto entidad proceso.")
             End If
 
-        Catch ex As Exception
+            Return True
 
+        Catch ex As Exception
+            MessageBox.Show(String.Format("ExecuteProcess: {0}", ex.Message))
         End Try
 
         Return False
@@ -346,6 +354,7 @@ Public Class CLS_Process
                     oForm.Show()
                 Else
                     oForm.ShowDialog(ParentForm)
+                    oForm.Dispose()
                 End If
 
                 oForm = Nothing

@@ -100,89 +100,92 @@ Public Class CLS_UserPermitions
                     End If
                 Next
 
-                For Each Nivel2_que_tieneHijos In listaHijos_Nivel3As_Nivel2
-                    Dim idNivel3 As Integer = Nivel2_que_tieneHijos.Item1
-                    Dim optionNivel3 As String = Nivel2_que_tieneHijos.Item2
-                    Dim m2 As String = Nivel2_que_tieneHijos.Item3
-                    'AQUI DEBE BUSCAR SI EL NIVEL3 TIENE HIJOS
-                    Dim TieneHijos As Boolean = False
-                    For Each HIJO As DataRow In dtMenuGeneral.Rows
-                        'Capturo todos los nodeos con IDPARENT00 = MODULO.ID 
-                        Dim idPadreHijo As Integer = Convert.ToInt32(HIJO("IDPADRE00"))
+                Do
+                    For Each Nivel2_que_tieneHijos In listaHijos_Nivel3As_Nivel2
+                        Dim idNivel3 As Integer = Nivel2_que_tieneHijos.Item1
+                        Dim optionNivel3 As String = Nivel2_que_tieneHijos.Item2
+                        Dim m2 As String = Nivel2_que_tieneHijos.Item3
+                        'AQUI DEBE BUSCAR SI EL NIVEL3 TIENE HIJOS
+                        Dim TieneHijos As Boolean = False
+                        For Each HIJO As DataRow In dtMenuGeneral.Rows
+                            'Capturo todos los nodeos con IDPARENT00 = MODULO.ID 
+                            Dim idPadreHijo As Integer = Convert.ToInt32(HIJO("IDPADRE00"))
 
-                        If idPadreHijo = idNivel3 Then
+                            If idPadreHijo = idNivel3 Then
 
-                            Dim opcionNivel4 As String
-                            Dim idhijoN4 As Integer
-                            TieneHijos = True
-                            idhijoN4 = Convert.ToInt32(HIJO("ID"))
-                            opcionNivel4 = HIJO("OPCION00").ToString()
-                            Dim nombremodulo As String = seccion_Modulo
-                            'Si el hijo no tiene hijos va a nivel3, si los tiene se revisa en el siguiente nivel
-                            If Not dtMenuGeneral.AsEnumerable().Any(Function(r)
-                                                                        Return Convert.ToInt32(r("IDPADRE00")) = idhijoN4
-                                                                    End Function) Then
-                                nivel3.Add((idhijoN4, opcionNivel4, nombremodulo))
-                            Else
-                                sonDelNivel3_y_modulo.Add((idhijoN4, opcionNivel4, nombremodulo))
+                                Dim opcionNivel4 As String
+                                Dim idhijoN4 As Integer
+                                TieneHijos = True
+                                idhijoN4 = Convert.ToInt32(HIJO("ID"))
+                                opcionNivel4 = HIJO("OPCION00").ToString()
+                                Dim nombremodulo As String = seccion_Modulo
+                                'Si el hijo no tiene hijos va a nivel3, si los tiene se revisa en el siguiente nivel
+                                If Not dtMenuGeneral.AsEnumerable().Any(Function(r)
+                                                                            Return Convert.ToInt32(r("IDPADRE00")) = idhijoN4
+                                                                        End Function) Then
+                                    nivel3.Add((idhijoN4, opcionNivel4, nombremodulo))
+                                Else
+                                    sonDelNivel3_y_modulo.Add((idhijoN4, opcionNivel4, nombremodulo))
+                                End If
                             End If
+                        Next
+
+                        'AQUI EVALUA SI; El nodo no tiene hijos, añádelo a nivel3
+                        If TieneHijos = False Then
+                            nivel3.Add((idNivel3, optionNivel3, m2))
                         End If
                     Next
 
-                    'AQUI EVALUA SI; El nodo no tiene hijos, añádelo a nivel3
-                    If TieneHijos = False Then
-                        nivel3.Add((idNivel3, optionNivel3, m2))
-                    End If
-                Next
+
+                    ' The list is emptied after its pass and then reused below to hold level-5 nodes
+                    ' that have children. Those nodes are walked by the loop over this list in the
+                    ' next round, under the same module.
+                    listaHijos_Nivel3As_Nivel2.Clear()
 
 
-                ' The list is emptied after its pass and then reused below to hold level-5 nodes
-                ' that have children. Those nodes are walked by the loop over this list on the
-                ' next module pass.
-                listaHijos_Nivel3As_Nivel2.Clear()
+                    For Each Nivel3_que_tieneHijos In sonDelNivel3_y_modulo
+                        Dim idNivel4 As Integer = Nivel3_que_tieneHijos.Item1
+                        Dim optionNivel4 As String = Nivel3_que_tieneHijos.Item2
+                        Dim modulo_3 As String = Nivel3_que_tieneHijos.Item3
 
+                        'AQUI DEBE BUSCAR SI EL NIVEL4 TIENE HIJOS
+                        Dim TieneHijos As Boolean = False
 
-                For Each Nivel3_que_tieneHijos In sonDelNivel3_y_modulo
-                    Dim idNivel4 As Integer = Nivel3_que_tieneHijos.Item1
-                    Dim optionNivel4 As String = Nivel3_que_tieneHijos.Item2
-                    Dim modulo_3 As String = Nivel3_que_tieneHijos.Item3
+                        For Each HIJO As DataRow In dtMenuGeneral.Rows
+                            'Capturo todos los nodeos con IDPARENT00 = MODULO.ID 
+                            Dim idPadreHijo As Integer = Convert.ToInt32(HIJO("IDPADRE00"))
 
-                    'AQUI DEBE BUSCAR SI EL NIVEL4 TIENE HIJOS
-                    Dim TieneHijos As Boolean = False
+                            If idPadreHijo = idNivel4 Then
 
-                    For Each HIJO As DataRow In dtMenuGeneral.Rows
-                        'Capturo todos los nodeos con IDPARENT00 = MODULO.ID 
-                        Dim idPadreHijo As Integer = Convert.ToInt32(HIJO("IDPADRE00"))
+                                Dim opcionNivel5 As String
+                                Dim idhijoN5 As Integer
+                                TieneHijos = True
+                                idhijoN5 = Convert.ToInt32(HIJO("ID"))
+                                opcionNivel5 = HIJO("OPCION00").ToString()
+                                Dim nombremodulo As String = seccion_Modulo
+                                ' Verificar si el nodo tiene hijos comparando el IDPADRE00 del nieto con el ID del nodo padre
+                                If Not dtMenuGeneral.AsEnumerable().Any(Function(r)
+                                                                            Return Convert.ToInt32(r("IDPADRE00")) = idhijoN5
+                                                                        End Function) Then
+                                    nivel3.Add((idhijoN5, opcionNivel5, nombremodulo))  ' No tiene hijos, agregar al nivel original
+                                Else
+                                    listaHijos_Nivel3As_Nivel2.Add((idhijoN5, opcionNivel5, nombremodulo))
+                                    ' Tiene hijos, moverlo al siguiente nivel
+                                End If
 
-                        If idPadreHijo = idNivel4 Then
-
-                            Dim opcionNivel5 As String
-                            Dim idhijoN5 As Integer
-                            TieneHijos = True
-                            idhijoN5 = Convert.ToInt32(HIJO("ID"))
-                            opcionNivel5 = HIJO("OPCION00").ToString()
-                            Dim nombremodulo As String = seccion_Modulo
-                            ' Verificar si el nodo tiene hijos comparando el IDPADRE00 del nieto con el ID del nodo padre
-                            If Not dtMenuGeneral.AsEnumerable().Any(Function(r)
-                                                                        Return Convert.ToInt32(r("IDPADRE00")) = idhijoN5
-                                                                    End Function) Then
-                                nivel3.Add((idhijoN5, opcionNivel5, nombremodulo))  ' No tiene hijos, agregar al nivel original
-                            Else
-                                listaHijos_Nivel3As_Nivel2.Add((idhijoN5, opcionNivel5, nombremodulo))
-                                ' Tiene hijos, moverlo al siguiente nivel
                             End If
+
+                        Next
+
+                        'AQUI EVALUA SI; El nodo no tiene hijos, añádelo a nivel3
+                        If TieneHijos = False Then
+                            nivel3.Add((idNivel4, optionNivel4, modulo_3))
 
                         End If
 
                     Next
-
-                    'AQUI EVALUA SI; El nodo no tiene hijos, añádelo a nivel3
-                    If TieneHijos = False Then
-                        nivel3.Add((idNivel4, optionNivel4, modulo_3))
-
-                    End If
-
-                Next
+                    sonDelNivel3_y_modulo.Clear()
+                Loop While listaHijos_Nivel3As_Nivel2.Count > 0
 
                 'Eliminar duplicados por ID conservando el primero
                 nivel3 = nivel3.GroupBy(Function(nodo) nodo.Item1).Select(Function(grupo) grupo.First()).ToList()
@@ -474,6 +477,7 @@ finishing:
 
 
         Catch ex As Exception
+            CallBak.FireEvent(New CLS_BackgroundResponseInfo With {.StepCustom = "HIDELOADING"})
             MessageBox.Show("Error al crear el archivo Excel: " & ex.Message)
             Return False
         End Try
