@@ -97,8 +97,8 @@ Public Class WinFormsTests
         Dim Archivo = Path.Combine(Dir, "profundo.xlsx")
         Assert.True(New CLS_UserPermitions().Exportacion_Modulos_Opciones_Usuarios(CallBack, Archivo))
         Using Libro As New XLWorkbook(Archivo)
-            Assert.Equal("|Almacén|Compras|", Renglon(Libro.Worksheet(1), 1).Substring(0, 17))
-            Assert.Equal("Usuarios/Menús|Conteo5|Proveedores", Renglon(Libro.Worksheet(1), 2).Substring(0, 34))
+            Assert.Equal("|Almacén|Compras||Ventas|", Renglon(Libro.Worksheet(1), 1))
+            Assert.Equal("Usuarios/Menús|Conteo5|Proveedores|Órdenes|Facturas|Notas de crédito", Renglon(Libro.Worksheet(1), 2))
         End Using
     End Sub
 
