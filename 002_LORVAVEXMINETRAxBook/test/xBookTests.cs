@@ -112,6 +112,7 @@ public class xBookTests
     [InlineData("C", "ARCHBookCompras", "B")]
     [InlineData("E", "ARCHBookVentasEmisor", "A")]
     [InlineData("V", "ARCHBookVentasReceptor", "Z")]
+    [InlineData("V", "ARCHBookVentasReceptor", "C")]
     public void GarberexConsultSF(string Tipo, string Parameter, string Serie)
     {
         Alta("eClient", "RFC", "EKU9003173C9", "EsEmiFact", 1, "CveSATRegimenFiscal", "601");
@@ -121,7 +122,7 @@ public class xBookTests
         System.IO.File.WriteAllText(File, "anterior");
         Assert.True(Run("GarberexConsultSF", Serie + Unico + ";" + Tipo + ";Serie", "Serie", Serie, "IdComprobanteSF", Serie + Unico));
         Assert.Empty(Shown);
-        if (Serie == "Z")
+        if (Serie == "Z" || Serie == "C")
             Assert.False(System.IO.File.Exists(File));
         else
             Assert.Contains("Serie=\"" + Serie + "\"", System.IO.File.ReadAllText(File));

@@ -1,4 +1,5 @@
 // Stand-in for the CFDI web service (http://127.0.0.1:5091): it looks the requested Serie up among the CFDI XML files in cfdi/ beside this file and answers status, seal and XML.
+// A CFDI in a subfolder of cfdi/ has that folder's name as its status (cfdi/ELIMINADO/ holds deleted ones); the others are "Vigente".
 using System.IO;
 using System.Linq;
 using System.Net;
@@ -21,10 +22,12 @@ static class CfdiService
         {
             var context = await listener.GetContextAsync();
             var serie = (await JsonSerializer.DeserializeAsync<JsonElement>(context.Request.InputStream)).GetProperty("Serie").GetString();
-            var cfdi = Directory.GetFiles(folder, "*.xml").Select(f => XDocument.Load(f).Root).FirstOrDefault(r => (string)r.Attribute("Serie") == serie);
+            var file = Directory.GetFiles(folder, "*.xml", SearchOption.AllDirectories).FirstOrDefault(f => (string)XDocument.Load(f).Root.Attribute("Serie") == serie);
+            var cfdi = file == null ? null : XDocument.Load(file).Root;
+            var status = Path.GetDirectoryName(file) == folder ? "Vigente" : Path.GetFileName(Path.GetDirectoryName(file));
             var answer = cfdi == null
                 ? new { status = "NO ENCONTRADO", sello = "", xmlresp = "" }
-                : new { status = "Vigente", sello = (string)cfdi.Attribute("Sello"), xmlresp = cfdi.ToString() };
+                : new { status, sello = (string)cfdi.Attribute("Sello"), xmlresp = cfdi.ToString() };
             await JsonSerializer.SerializeAsync(context.Response.OutputStream, answer);
             context.Response.Close();
         }
