@@ -59,9 +59,9 @@ Public Class FrameworkTests
     <Fact> Sub EstructurasDeBooks()
         Dim Supplier As New CLS_SupplierBAL
         Dim Structure1 = New Client().GetClientsBookStructure("Minetra")
-        Assert.Equal(56, Structure1.Template.Fields.Count)
+        Assert.Equal(57, Structure1.Template.Fields.Count)
         Assert.Equal("prueba", Structure1.BookInfo.LastUser)
-        Assert.Equal(56, Supplier.GetBookStructure("Minetra").Template.Fields.Count)
+        Assert.Equal(57, Supplier.GetBookStructure("Minetra").Template.Fields.Count)
         Assert.Equal("eSupplierUser", Supplier.GetBookStructureSupplierUsers("Minetra").BookInfo.Name)
         SqlHelper.ExecuteNonQuery("IF NOT EXISTS (select Id from dbPLANTILLAS_CAMPOS where Id = 159) insert into dbPLANTILLAS_CAMPOS (Id, TemplateId, FieldName) values (159, 150, 'CampoManual')", Cs)
         Dim Template = Supplier.GetBookStructure("Minetra").Template
@@ -90,13 +90,17 @@ Public Class FrameworkTests
         Dim Template As New CLS_Template("NoExiste")
         Assert.Equal(0, Template.Id)
         Assert.Empty(Template.Fields)
-        ' En un catálogo propio sin eSupplier registrado no se crea la ayuda de proveedores.
+        ' En un catálogo propio sin eSupplier registrado no se crea la ayuda de proveedores; sin Agenda_Sistema
+        ' el integrador de clientes se crea sin agenda.
         Dim Config = [GLOBAL].CONFIG, Other = Cs.Replace("T003", "T003S")
         [GLOBAL].CONFIG = New CLS_ConfigInfo With {.SystemConnectionString = Other}
         Try
             SqlHelper.ExecuteNonQuery("delete from dbBLOQUES where des_bloq = 'eSupplier'", Other)
             Assert.Equal(0, CLS_SupplierBAL.GetSupplierHelpConfiguration())
             Assert.Equal(0, SqlHelper.ExecuteScalar("select count(*) from dbTAB_EST where Description = 'AYUDA-PROVEEDORES'", Other))
+            SqlHelper.ExecuteNonQuery("delete from dbBLOQUES where des_bloq = 'Agenda_Sistema'", Other)
+            Dim Integrador = New Client().GetOrCreateDefaultIntegrador()
+            Assert.True(Integrador.Id > 0 AndAlso Integrador.ScheduleId = 0)
         Finally
             [GLOBAL].CONFIG = Config
         End Try

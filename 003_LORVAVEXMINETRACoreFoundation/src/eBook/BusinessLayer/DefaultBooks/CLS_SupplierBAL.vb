@@ -1132,6 +1132,7 @@ Namespace eBOOK.BusinessLayer.DefaultBooks
                 TemplateFiel.Read_Only = False
                 TemplateFiel.SectionType = "E"
                 TemplateFiel.TabIndex = 165
+                SupplierFieldCollection.Add(TemplateFiel)
                 TemplateFiel = New eBook.BusinessLayer.CLS_Template_Fields()
                 TemplateFiel.Description = "Grupo"
                 TemplateFiel.SectionType = "E"

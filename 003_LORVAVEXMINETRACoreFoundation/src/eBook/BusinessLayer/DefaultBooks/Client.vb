@@ -1141,6 +1141,7 @@ Namespace eBOOK.BusinessLayer.DefaultBooks
                 field.Read_Only = False
                 field.SectionType = "E"
                 field.TabIndex = 165
+                collection.Add(field)
 
                 field = New CoreFoundation.eBook.BusinessLayer.CLS_Template_Fields
                 field.Description = "Grupo"
@@ -1427,9 +1428,8 @@ Namespace eBOOK.BusinessLayer.DefaultBooks
 
                 If bookId > 0 Then
                     ' The schedule has to exist before the integrador is saved, because its Id is
-                    ' copied into ScheduleId below. This depends on the "Agenda_Sistema" book
-                    ' being registered, since otherwise GetOrCreateDefaultSchedule returns
-                    ' Nothing.
+                    ' copied into ScheduleId below. While the "Agenda_Sistema" book is not
+                    ' registered, GetOrCreateDefaultSchedule returns Nothing and ScheduleId stays 0.
                     Dim scheduleInfo As CLS_ScheduleConfigInfo = GetOrCreateDefaultSchedule()
 
                     ' An object returned with Id <= 0 is reused and filled in. A new instance is
@@ -1441,7 +1441,7 @@ Namespace eBOOK.BusinessLayer.DefaultBooks
                     integradorBAL.Clave = m_DefaultIntegradorCode
                     integradorBAL.Descripcion = "Integrador default del sistema para ver los clientes."
                     integradorBAL.Nombre = "Integrador Clientes"
-                    integradorBAL.ScheduleId = scheduleInfo.Id
+                    integradorBAL.ScheduleId = If(scheduleInfo Is Nothing, 0, scheduleInfo.Id)
                     integradorBAL.UsarAgenda = True
                     ' Saving here assigns the Id, and both the subset link and the contacts tab
                     ' below need that Id. Keep this Save ahead of them.
