@@ -9,6 +9,13 @@ Public Class CLS_Email
     Public Shared LorvavexSmtpPass As String = CLS_Encryption.AES256_Decrypt("ty+op7DdkAVlZ5VVwtfTGQ==")
 
 
+    ''' <summary>
+    ''' Valor TEXT del archivo de calendario: barra invertida, punto y coma, coma y saltos de línea escapados.
+    ''' </summary>
+    Friend Shared Function IcsText(Value As String) As String
+        Return If(Value, "").Replace("\", "\\").Replace(";", "\;").Replace(",", "\,").Replace(vbCrLf, "\n").Replace(vbCr, "\n").Replace(vbLf, "\n")
+    End Function
+
     'OJO desde importaciones de contratos ya no se usa este metodo, por El de SMTP del banco
     Public Shared Function SendNotificationEmail(SMTPServer As String, SMTPort As Integer, SMTP_Login As String, SMT_Pass As String, EnableSSL As Boolean, SrtFrom As String, srTo As String, displayNameFrom As String, srtSubjet As String, srtMessage As String, StartDate As Date, EndDate As Date, Location As String) As Integer
         Dim result As Integer
@@ -32,15 +39,15 @@ Public Class CLS_Email
                 event_CL.AppendLine("BEGIN:VEVENT")
 
                 event_CL.AppendLine($"DTSTART:{StartDate.ToUniversalTime():yyyyMMddTHHmmssZ}")
-                event_CL.AppendLine($"DTSTAMP:{Date.SpecifyKind(Now(), DateTimeKind.Utc):yyyyMMddTHHmmssZ}")
+                event_CL.AppendLine($"DTSTAMP:{Date.UtcNow:yyyyMMddTHHmmssZ}")
                 event_CL.AppendLine($"DTEND:{EndDate.ToUniversalTime():yyyyMMddTHHmmssZ}")
-                event_CL.AppendLine($"LOCATION: {Location}")
+                event_CL.AppendLine($"LOCATION: {IcsText(Location)}")
                 event_CL.AppendLine($"UID:{Guid.NewGuid()}")
-                event_CL.AppendLine($"DESCRIPTION:{srtMessage}")
-                event_CL.AppendLine($"X-ALT-DESC;FMTTYPE=text/html:{srtMessage}")
-                event_CL.AppendLine($"SUMMARY:{srtSubjet}")
+                event_CL.AppendLine($"DESCRIPTION:{IcsText(srtMessage)}")
+                event_CL.AppendLine($"X-ALT-DESC;FMTTYPE=text/html:{IcsText(srtMessage)}")
+                event_CL.AppendLine($"SUMMARY:{IcsText(srtSubjet)}")
                 event_CL.AppendLine($"ORGANIZER:MAILTO:{SrtFrom}")
-                event_CL.AppendLine($"ATTENDEE;CN =")
+                event_CL.AppendLine($"ATTENDEE;RSVP=TRUE:mailto:{srTo}")
                 event_CL.AppendLine($"ATTENDEE;CN=""{displayNameFrom}"";RSVP=TRUE:mailto:{SrtFrom}")
 
                 event_CL.AppendLine("BEGIN:VALARM")
@@ -108,15 +115,15 @@ Public Class CLS_Email
                 event_CL.AppendLine("BEGIN:VEVENT")
 
                 event_CL.AppendLine($"DTSTART:{StartDate.ToUniversalTime():yyyyMMddTHHmmssZ}")
-                event_CL.AppendLine($"DTSTAMP:{Date.SpecifyKind(Now(), DateTimeKind.Utc):yyyyMMddTHHmmssZ}")
+                event_CL.AppendLine($"DTSTAMP:{Date.UtcNow:yyyyMMddTHHmmssZ}")
                 event_CL.AppendLine($"DTEND:{EndDate.ToUniversalTime():yyyyMMddTHHmmssZ}")
-                event_CL.AppendLine($"LOCATION: {Location}")
+                event_CL.AppendLine($"LOCATION: {IcsText(Location)}")
                 event_CL.AppendLine($"UID:{Guid.NewGuid()}")
-                event_CL.AppendLine($"DESCRIPTION:{srtMessage}")
-                event_CL.AppendLine($"X-ALT-DESC;FMTTYPE=text/html:{srtMessage}")
-                event_CL.AppendLine($"SUMMARY:{srtSubjet}")
+                event_CL.AppendLine($"DESCRIPTION:{IcsText(srtMessage)}")
+                event_CL.AppendLine($"X-ALT-DESC;FMTTYPE=text/html:{IcsText(srtMessage)}")
+                event_CL.AppendLine($"SUMMARY:{IcsText(srtSubjet)}")
                 event_CL.AppendLine($"ORGANIZER:MAILTO:{SrtFrom}")
-                event_CL.AppendLine($"ATTENDEE;CN =")
+                event_CL.AppendLine($"ATTENDEE;RSVP=TRUE:mailto:{srTo}")
                 event_CL.AppendLine($"ATTENDEE;CN=""{displayNameFrom}"";RSVP=TRUE:mailto:{SrtFrom}")
 
                 event_CL.AppendLine("BEGIN:VALARM")

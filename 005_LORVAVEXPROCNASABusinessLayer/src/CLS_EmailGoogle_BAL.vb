@@ -71,8 +71,7 @@ Public Class CLS_EmailGoogle_BAL
     End Sub
 
     ''' <summary>
-    ''' Client-secrets JSON text for most overloads. SendMail(DisplayName, Email, Subject, Body)
-    ''' and the two overloads with CC and attachments open it as a file path instead.
+    ''' Client-secrets JSON text, as GetConfigGoogle reads it. Every overload parses it as JSON.
     ''' </summary>
     Public Property Credentials As String
 
@@ -713,14 +712,10 @@ Public Class CLS_EmailGoogle_BAL
         Dim validaResult As ResultEmail = Me.Validate
         If validaResult IsNot Nothing Then Return validaResult
 
-        If Not System.IO.File.Exists(Credentials) Then
-            Return New ResultEmail With {.Sended = False, .Message = "Archivo de credenciales no encontrado."}
-        End If
-
         Try
 
             Dim credential As UserCredential
-            Using stream As New FileStream(Credentials, FileMode.Open, FileAccess.Read)
+            Using stream As New MemoryStream(System.Text.Encoding.UTF8.GetBytes(Credentials))
                 Dim credPath As String = Environment.GetFolderPath(System.Environment.SpecialFolder.Personal)
                 credPath = Path.Combine(credPath, ".credentials/gmail-dotnet-quickstart.json")
                 credential = GoogleWebAuthorizationBroker.AuthorizeAsync(
@@ -772,12 +767,8 @@ Public Class CLS_EmailGoogle_BAL
 
         Try
 
-            If Not System.IO.File.Exists(Credentials) Then
-                Return New ResultEmail With {.Sended = False, .Message = "Archivo de credenciales no encontrado."}
-            End If
-
             Dim credential As UserCredential
-            Using stream As New FileStream(Credentials, FileMode.Open, FileAccess.Read)
+            Using stream As New MemoryStream(System.Text.Encoding.UTF8.GetBytes(Credentials))
                 Dim credPath As String = Environment.GetFolderPath(System.Environment.SpecialFolder.Personal)
                 credPath = Path.Combine(credPath, ".credentials/gmail-dotnet-quickstart.json")
                 credential = GoogleWebAuthorizationBroker.AuthorizeAsync(
@@ -854,10 +845,7 @@ Public Class CLS_EmailGoogle_BAL
         Try
 
             Dim credential As UserCredential
-            ' This overload opens Credentials read-only as the path of a client-secrets file. The
-            ' overloads that wrap it in a MemoryStream parse it as JSON text, so one Credentials
-            ' value cannot suit both kinds.
-            Using stream As New FileStream(Credentials, FileMode.Open, FileAccess.Read)
+            Using stream As New MemoryStream(System.Text.Encoding.UTF8.GetBytes(Credentials))
                 Dim credPath As String = Environment.GetFolderPath(System.Environment.SpecialFolder.Personal)
                 credPath = Path.Combine(credPath, ".credentials/gmail-dotnet-quickstart.json")
                 credential = GoogleWebAuthorizationBroker.AuthorizeAsync(

@@ -38,8 +38,12 @@ Public Class EmailTests
     <Theory, InlineData("SMTP", "smtp"), InlineData("SENDGRID", "sendgrid"), InlineData("GOOGLE", "gmail")>
     Sub SendNotificationEmailAdjuntaInvitacion(Nombre As String, Servicio As String)
         Metodo(Nombre)
-        CLS_Email.SendNotificationEmail("127.0.0.1", 2525, "", "", True, "sistema@minetra.test", "ana@minetra.test", "Sistema", Asunto, "Junta", Now, Now.AddHours(1), "Sala 1")
-        Assert.Contains("invite.ics", Recibidos(Servicio).Single())
+        CLS_Email.SendNotificationEmail("127.0.0.1", 2525, "", "", True, "sistema@minetra.test", "ana@minetra.test", "Sistema", Asunto, "Junta, sala" & vbLf & "Piso 2", Now, Now.AddHours(1), "Sala 1, piso 2")
+        Dim Correo = Recibidos(Servicio).Single()
+        ' El invite.ics va en base64; cada línea empieza con su propiedad y las comas van escapadas.
+        Dim Ics = Encoding.UTF8.GetString(Convert.FromBase64String(Regex.Match(Correo, "QkVHSU46VkNBTEVOREFS[A-Za-z0-9+/\r\n]*=*").Value.Replace(vbCr, "").Replace(vbLf, "")))
+        Assert.Contains("Sala 1\, piso 2", Ics)
+        Assert.All(Ics.Split({vbCrLf, vbLf}, StringSplitOptions.RemoveEmptyEntries), Sub(Linea) Assert.Matches("^[A-Z-]+[;:]", Linea))
     End Sub
 
     <Fact> Sub SendEmailBySendGridPorSmtpUnCorreoPorDestinatario()
@@ -66,6 +70,7 @@ Public Class EmailTests
         Dim Config = CLS_EmailGoogle_BAL.GetConfigGoogle()
         Dim Google As New CLS_EmailGoogle_BAL(Config("Credentials"), Config("NameApp"))
         Assert.Equal("Correo enviado correctamente.", Google.SendMail("sistema@minetra.test", "Sistema", "ana@minetra.test", Asunto, "Hola", False, False).Message)
+        Assert.True(Google.SendMail("Sistema", "ana@minetra.test", Asunto, "Hola").Sended)
         Assert.False(New CLS_EmailGoogle_BAL("", "").SendMail("Sistema", {"ana@minetra.test"}, Asunto, "Hola", False, False, {}).Sended)
     End Sub
 
@@ -80,10 +85,8 @@ Public Class EmailTests
         Next
     End Sub
 
-    <Fact> Sub GoogleConCopiaYAdjuntosLeeLasCredencialesDelArchivo()
-        Dim Credenciales = Path.GetTempFileName()
-        File.WriteAllText(Credenciales, CLS_EmailGoogle_BAL.GetConfigGoogle()("Credentials"))
-        Dim Google As New CLS_EmailGoogle_BAL(Credenciales, "MINETRA")
+    <Fact> Sub GoogleConCopiaYAdjuntos()
+        Dim Google As New CLS_EmailGoogle_BAL(CLS_EmailGoogle_BAL.GetConfigGoogle()("Credentials"), "MINETRA")
         Dim Para As New List(Of String) From {"ana@minetra.test"}, Copia As New List(Of String) From {"jefe@minetra.test"}, Adjuntos As New List(Of String) From {Adjunto}
         Assert.True(Google.SendMail("sistema@minetra.test", "Sistema", Para, Copia, Asunto, "Hola", Adjuntos).Sended)
         Assert.True(Google.SendMail(Asunto, "Hola", Para, Copia, Adjuntos).Sended)
