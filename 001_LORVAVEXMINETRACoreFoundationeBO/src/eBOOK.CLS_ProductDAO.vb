@@ -507,9 +507,9 @@ Public Class CLS_ProductDAO
     ''' </summary>
     Public Function GetReport() As DataTable
         Dim Result As DataTable = Nothing
-        Dim MaesterTablename = LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.Functions.GetHeaderTableName(BookName)
-        Dim eCurrencyTableName = LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.Functions.GetHeaderTableName("eCurrency")
-        Dim CategoryTableName = LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.Functions.GetHeaderTableName("eProductCategory")
+        Dim MaesterTablename = LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.Functions.GetHeaderTableName(BookName, Me.ConnectionString)
+        Dim eCurrencyTableName = LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.Functions.GetHeaderTableName("eCurrency", Me.ConnectionString)
+        Dim CategoryTableName = LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.Functions.GetHeaderTableName("eProductCategory", Me.ConnectionString)
         If Not String.IsNullOrEmpty(MaesterTablename) Then
             Dim REsult0 = SqlHelper.ExecuteDatatable(String.Format("select A.num_doc as Id, A.{1} as Name, A.{2} as Code, C.{0} as Category, A.ValorUnitario as Price, A.Impuesto as Tax, B.Currency05 as Currency, A.DescripcionLarga as Description ", "Name01", "Descripcion", "Clave") &
                                         String.Format("From {0} as A Inner Join " & eCurrencyTableName & " as B on B.num_doc = A.IdMoneda INNER JOIN " & CategoryTableName & " as C on  C.Num_doc = A.IdCategoria where A.num_doc > 0 ORDER BY A.{1}", MaesterTablename, "Descripcion", "Clave"), Me.ConnectionString)
@@ -530,7 +530,7 @@ Public Class CLS_ProductDAO
     ''' </summary>
     Public Function GetSimpleHelpTable() As DataTable
         Dim Result As DataTable = Nothing
-        Dim MaesterTablename = LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.Functions.GetHeaderTableName(BookName)
+        Dim MaesterTablename = LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.Functions.GetHeaderTableName(BookName, Me.ConnectionString)
         If Not String.IsNullOrEmpty(MaesterTablename) Then
             Result = SqlHelper.ExecuteDatatable(String.Format("select num_doc as Id, {0} as Code, {1} as Name, {2} as CategoryId from {3} where num_doc > 0;", "Clave", "Descripcion", "IdCategoria", MaesterTablename), Me.ConnectionString)
         Else
@@ -595,9 +595,9 @@ Public Class CLS_ProductDAO
         Try
             Dim CLS_MAESTRA As New CLS_MAESTRA
             CLS_MAESTRA.ConnectionString = ConnectionString
-            ' The table name is looked up without the ConnectionString parameter, while the
-            ' statement below runs with it.
-            Dim MaesterTablename = LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.Functions.GetHeaderTableName(BookName)
+            ' The table name is looked up on the database of the ConnectionString parameter, the
+            ' same one the statement below runs on.
+            Dim MaesterTablename = CLS_MAESTRA.GetHeaderTableName(BookName)
             Dim CLS_ProductInfo As New LORVAVEX.MINETRA.CoreFoundation.eBOOK.EntityObjects.DefaultBooks.CLS_ProductInfo
             If Not String.IsNullOrEmpty(MaesterTablename) Then
                 Dim MySQl As New System.Text.StringBuilder
