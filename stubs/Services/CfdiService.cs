@@ -22,12 +22,10 @@ static class CfdiService
         {
             var context = await listener.GetContextAsync();
             var serie = (await JsonSerializer.DeserializeAsync<JsonElement>(context.Request.InputStream)).GetProperty("Serie").GetString();
-            var file = Directory.GetFiles(folder, "*.xml", SearchOption.AllDirectories).FirstOrDefault(f => (string)XDocument.Load(f).Root.Attribute("Serie") == serie);
-            var cfdi = file == null ? null : XDocument.Load(file).Root;
-            var status = Path.GetDirectoryName(file) == folder ? "Vigente" : Path.GetFileName(Path.GetDirectoryName(file));
+            var (file, cfdi) = Directory.GetFiles(folder, "*.xml", SearchOption.AllDirectories).Select(f => (f, XDocument.Load(f).Root)).FirstOrDefault(c => (string)c.Root.Attribute("Serie") == serie);
             var answer = cfdi == null
                 ? new { status = "NO ENCONTRADO", sello = "", xmlresp = "" }
-                : new { status, sello = (string)cfdi.Attribute("Sello"), xmlresp = cfdi.ToString() };
+                : new { status = Path.GetDirectoryName(file) == folder ? "Vigente" : Path.GetFileName(Path.GetDirectoryName(file)), sello = (string)cfdi.Attribute("Sello"), xmlresp = cfdi.ToString() };
             await JsonSerializer.SerializeAsync(context.Response.OutputStream, answer);
             context.Response.Close();
         }
