@@ -7,7 +7,7 @@ Imports LORVAVEX.MINETRA.CoreFoundation.CRM.EntityObjects
 Imports LORVAVEX.MINETRA.BackEndCore
 
 ''' <summary>
-''' Contabilidad electrónica (Guardata, licencias) y CRM de hoteles (issues 7 y 8) contra el sustituto de SQL Server.
+''' Contabilidad electrónica (Guardata, licencias) y CRM de hoteles contra el sustituto de SQL Server.
 ''' </summary>
 Public Class AccountingCrmTests
     Private Shared ReadOnly Rnd As New Random

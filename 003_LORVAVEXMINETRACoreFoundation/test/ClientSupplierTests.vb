@@ -5,7 +5,7 @@ Imports LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.DefaultBooks
 Imports LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects.DefaultBooks
 
 ''' <summary>
-''' Clientes y proveedores (issue 6) por Client y CLS_SupplierBAL contra el sustituto de SQL Server.
+''' Clientes y proveedores por Client y CLS_SupplierBAL contra el sustituto de SQL Server.
 ''' </summary>
 Public Class ClientSupplierTests
     Private Const Sys As String = "Data Source=127.0.0.1,14330;Initial Catalog=T003;User ID=sa;Password=minetra;"

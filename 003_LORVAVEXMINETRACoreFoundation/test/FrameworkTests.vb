@@ -13,7 +13,7 @@ Imports LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects.InternalBooks
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
-''' Marco de books detrás de Client y CLS_SupplierBAL (issue 5) contra el sustituto de SQL Server.
+''' Marco de books detrás de Client y CLS_SupplierBAL contra el sustituto de SQL Server.
 ''' </summary>
 Public Class FrameworkTests
     Const Cs = "Data Source=127.0.0.1,14330;Initial Catalog=T003;User ID=sa;Password=minetra;"
