@@ -8,129 +8,129 @@ namespace LORVAVEX.MINETRA.xBook
 	public partial class xBook
 	{
 		/// <summary>
-		/// Runs the hook named by text and reports whether the calling operation may go on. Names
+		/// Runs the hook named by hookName and reports whether the calling operation may go on. Names
 		/// are matched exactly and case-sensitively; an unknown, misspelled or null name matches no
 		/// case and returns true, so the operation is never blocked by a bad name.
 		/// </summary>
-		private static async Task<bool> CommandDispatch(object book, object sender, string text)
+		private static async Task<bool> CommandDispatch(object book, object sender, string hookName)
 		{
 			// Starts as true so that unmatched names, and the hooks whose result is ignored below,
 			// let the caller continue.
-			bool flag = true;
+			bool mayContinue = true;
 			// Copied before any hook runs so every routine reads the current configuration through
 			// Mod_Global.
 			Mod_Global.gConfig = GLOBAL.CONFIG;
-			switch (text)
+			switch (hookName)
 			{
 				case "General_FuncionPrueba1":
-					flag = xBook.General_FuncionPrueba1();
+					mayContinue = xBook.General_FuncionPrueba1();
 					break;
 				case "General_FuncionPrueba2":
-					flag = xBook.General_FuncionPrueba2(sender);
+					mayContinue = xBook.General_FuncionPrueba2(sender);
 					break;
 				case "DuracionEvento":
-					flag = xBook.DuracionEvento(book, sender);
+					mayContinue = xBook.DuracionEvento(book, sender);
 					break;
 				case "RentaSalon":
-					flag = xBook.RentaSalon(book, sender);
+					mayContinue = xBook.RentaSalon(book, sender);
 					break;
 				case "EventoDuracPrecio":
-					flag = xBook.EventoDuracPrecio(book, sender);
+					mayContinue = xBook.EventoDuracPrecio(book, sender);
 					break;
 				case "TecmEventoDuracPrecio":
-					flag = xBook.TecmEventoDuracPrecio(book, sender);
+					mayContinue = xBook.TecmEventoDuracPrecio(book, sender);
 					break;
 				case "CamBanqEventoDuracPrecio":
-					flag = xBook.CamBanqEventoDuracPrecio(book, sender);
+					mayContinue = xBook.CamBanqEventoDuracPrecio(book, sender);
 					break;
 				case "VillBanqEventoDuracPrecio":
-					flag = xBook.VillBanqEventoDuracPrecio(book, sender);
+					mayContinue = xBook.VillBanqEventoDuracPrecio(book, sender);
 					break;
 				case "ConvierteAMayusculas":
-					flag = xBook.ConvierteAMayusculas(sender);
+					mayContinue = xBook.ConvierteAMayusculas(sender);
 					break;
 				case "Totales":
-					flag = xBook.Totales(book, sender);
+					mayContinue = xBook.Totales(book, sender);
 					break;
 				case "Aldevia_NoFacturar":
-					flag = xBook.Aldevia_NoFacturar(book, sender);
+					mayContinue = xBook.Aldevia_NoFacturar(book, sender);
 					break;
 				case "ZenreVik":
-					flag = xBook.ZenreVik(book, sender);
+					mayContinue = xBook.ZenreVik(book, sender);
 					break;
 				case "TotalAPagarALetra":
-					flag = xBook.TotalAPagarALetra(book, sender);
+					mayContinue = xBook.TotalAPagarALetra(book, sender);
 					break;
 				case "NumeroALetra":
-					flag = xBook.NumeroALetra(book, sender);
+					mayContinue = xBook.NumeroALetra(book, sender);
 					break;
 				// The hook name carries a prefix that the routine name does not; the dispatch key
 				// must match what callers send, not the method name.
 				case "NorvoVia_ObtenPaisEstadoDePrefactura":
-					flag = xBook.ObtenPaisEstadoDePrefactura(book, sender);
+					mayContinue = xBook.ObtenPaisEstadoDePrefactura(book, sender);
 					break;
 				case "ObtenerCuentasReferenciadas":
-					flag = xBook.ObtenerCuentasReferenciadas(book, sender);
+					mayContinue = xBook.ObtenerCuentasReferenciadas(book, sender);
 					break;
 				case "GetProjectOrderDescription":
-					flag = xBook.GetProjectOrderDescription(book, sender);
+					mayContinue = xBook.GetProjectOrderDescription(book, sender);
 					break;
 				case "cxcObtenerFacturasDelCliente":
-					flag = xBook.cxcObtenerFacturasDelCliente(book, sender);
+					mayContinue = xBook.cxcObtenerFacturasDelCliente(book, sender);
 					break;
 				case "MinetraMatricula":
-					flag = xBook.MinetraMatricula(book, sender);
+					mayContinue = xBook.MinetraMatricula(book, sender);
 					break;
 				case "Inventarios_ValidaEntradaTraspaso":
-					flag = xBook.Inventarios_ValidaEntradaTraspaso(book, sender);
+					mayContinue = xBook.Inventarios_ValidaEntradaTraspaso(book, sender);
 					break;
 				case "SINF_CategoriaCuenta":
-					flag = xBook.SINF_CategoriaCuenta(book, sender);
+					mayContinue = xBook.SINF_CategoriaCuenta(book, sender);
 					break;
 				case "SINF_CveBusqueda2":
-					flag = xBook.SINF_CveBusqueda2(book, sender);
+					mayContinue = xBook.SINF_CveBusqueda2(book, sender);
 					break;
 				case "SINF_MuestraPagosAfacturas":
-					flag = xBook.SINF_MuestraPagosAfacturas(book, sender);
+					mayContinue = xBook.SINF_MuestraPagosAfacturas(book, sender);
 					break;
 				case "Clinica_ListaDePrecio":
-					flag = xBook.Clinica_ListaDePrecio(book, sender);
+					mayContinue = xBook.Clinica_ListaDePrecio(book, sender);
 					break;
 				case "Clinica_ListaDePrecio_Polizas":
-					flag = xBook.Clinica_ListaDePrecio_Polizas(book, sender);
+					mayContinue = xBook.Clinica_ListaDePrecio_Polizas(book, sender);
 					break;
 				case "Clinica_DependienteBeneficiario":
-					flag = xBook.Clinica_DependienteBeneficiario(book, sender);
+					mayContinue = xBook.Clinica_DependienteBeneficiario(book, sender);
 					break;
 				case "Clinica_CalcularEdad":
-					flag = xBook.Clinica_CalcularEdad(book, sender);
+					mayContinue = xBook.Clinica_CalcularEdad(book, sender);
 					break;
 				case "Clinica_SINF_ExtraerNumAutorizacionXML":
-					flag = xBook.Clinica_SINF_ExtraerNumAutorizacionXML(book, sender);
+					mayContinue = xBook.Clinica_SINF_ExtraerNumAutorizacionXML(book, sender);
 					break;
 				case "Clinica_PolizasPacientes_CampoEncabezado_ListaDePrecio":
-					flag = xBook.Clinica_PolizasPacientes_CampoEncabezado_ListaDePrecio(book, sender);
+					mayContinue = xBook.Clinica_PolizasPacientes_CampoEncabezado_ListaDePrecio(book, sender);
 					break;
 				case "Clinica_AccesoDirectoPoliza":
-					flag = xBook.Clinica_AccesoDirectoPoliza(book, sender);
+					mayContinue = xBook.Clinica_AccesoDirectoPoliza(book, sender);
 					break;
 				case "Clinica_cxcRetencion_DatosFactura":
-					flag = xBook.Clinica_cxcRetencion_DatosFactura(book, sender);
+					mayContinue = xBook.Clinica_cxcRetencion_DatosFactura(book, sender);
 					break;
 				case "Ecuador_DatosFacturaManual":
-					flag = xBook.Ecuador_DatosFacturaManual(book, sender);
+					mayContinue = xBook.Ecuador_DatosFacturaManual(book, sender);
 					break;
 				case "GSM_Contratos_TipoDeRenta":
-					flag = xBook.GSM_Contratos_TipoDeRenta(book, sender);
+					mayContinue = xBook.GSM_Contratos_TipoDeRenta(book, sender);
 					break;
 				case "GSM_ContratosRentas_CalculaImporte":
-					flag = xBook.GSM_ContratosRentas_CalculaImporte(book, sender);
+					mayContinue = xBook.GSM_ContratosRentas_CalculaImporte(book, sender);
 					break;
 				case "GSM_VentasRentaVariable_PeriodoMoneda":
-					flag = xBook.GSM_VentasRentaVariable_PeriodoMoneda(book, sender);
+					mayContinue = xBook.GSM_VentasRentaVariable_PeriodoMoneda(book, sender);
 					break;
-				// These four hooks return no verdict, so flag stays true and they can never stop
-				// the caller.
+				// The results of these four hooks are ignored, so mayContinue stays true and they can
+				// never stop the caller.
 				case "Habilitar_Deshabilitar_Campos":
 					xBook.HabilitarDeshabilitarCampos(book, sender);
 					break;
@@ -146,7 +146,7 @@ namespace LORVAVEX.MINETRA.xBook
 					await xBook.GarberexConsultSF(book, sender);
 					break;
 			}
-			return flag;
+			return mayContinue;
 		}
 	}
 }

@@ -198,8 +198,8 @@ namespace LORVAVEX.MINETRA.xBook
                 // file-name stem, book type and the header field that holds the series, so the
                 // parameter string must carry at least three entries or this throws and the catch
                 // shows the message.
-                string strNumserie = Book.BookHeaderXtraUserControlPrincipal.objDocumentUI.GetFieldValue(Sender.Field.FunctionInParameters.Split(';')[2].ToString()).ToString().Trim();
-                string jsonResponse = string.Empty;
+                string strNumserie = Book.BookHeaderXtraUserControlPrincipal.objDocumentUI.GetFieldValue(Sender.Field.FunctionInParameters.Split(';')[2]).ToString().Trim();
+                string xmlResponse = string.Empty;
                 Consumer consumer = new Consumer();
                
                 //trae info del emisor para verificar si pone version 4.0
@@ -218,36 +218,35 @@ namespace LORVAVEX.MINETRA.xBook
                 }// fin  trae info del emisor para verificar si pone vesion 4.0
                 
                 string validacion = string.Empty;
-                var obj = consumer.GetResponse();
+                var serviceResponse = consumer.GetResponse();
                 // Any of these status codes ends the fetch as "error", whether or not a seal came
                 // back.
-                if (((obj.status.IndexOf("MULTIPLE") >= 0 || obj.status.IndexOf("MULTIPLE") >= 0) || ((obj.status.IndexOf("TICK-10008") >= 0 || obj.status.IndexOf("TICK-10001") >= 0) || (obj.status.IndexOf("TICK-10005") >= 0 || obj.status.IndexOf("TICK-10003") >= 0))) || (obj.status.IndexOf("TICK-10010") >= 0 || obj.status.IndexOf("TICK-10015") >= 0))
+                if ((serviceResponse.status.IndexOf("MULTIPLE") >= 0 || ((serviceResponse.status.IndexOf("TICK-10008") >= 0 || serviceResponse.status.IndexOf("TICK-10001") >= 0) || (serviceResponse.status.IndexOf("TICK-10005") >= 0 || serviceResponse.status.IndexOf("TICK-10003") >= 0))) || (serviceResponse.status.IndexOf("TICK-10010") >= 0 || serviceResponse.status.IndexOf("TICK-10015") >= 0))
                 {
-                    MessageBox.Show($"Comunicarse a LORVAVEX MINETRA al ext 310 para verificar el status del error. \n\n STATUS={obj.status}");
-                    jsonResponse = "error";
+                    MessageBox.Show($"Comunicarse a LORVAVEX MINETRA al ext 310 para verificar el status del error. \n\n STATUS={serviceResponse.status}");
+                    xmlResponse = "error";
                 }
                 else
                 {
-                    bool v = !string.IsNullOrEmpty(obj.sello);
-                    if (v)
+                    if (!string.IsNullOrEmpty(serviceResponse.sello))
                     {
-                        string validacionServicioEncontrado = validacion = string.Format("{0}", obj.status);
+                        validacion = serviceResponse.status;
                         // validacion takes the status, so a seal whose status is empty, still
                         // running, pending or false is "error"; otherwise the XML is kept unless
                         // the CFDI was deleted.
                         if (validacion == string.Empty || validacion.Contains("En Curso") || validacion.Contains("Pendiente de ejecutar") || validacion.Contains("False"))
                         {
-                            jsonResponse = "error";
+                            xmlResponse = "error";
                         }
                         else
                         {
-                            if ((validacionServicioEncontrado.Contains("ELIMINADO")))
+                            if (validacion.Contains("ELIMINADO"))
                             {
-                                jsonResponse = "error";
+                                xmlResponse = "error";
                             }
                             else
                             {
-                                jsonResponse = obj.xmlresp;
+                                xmlResponse = serviceResponse.xmlresp;
                             }
                         }
 
@@ -277,32 +276,30 @@ namespace LORVAVEX.MINETRA.xBook
 
                 // On "error" or an empty response, nothing is written and the files from any
                 // earlier fetch are removed, so no stale XML stays beside the document.
-                if (!(string.IsNullOrEmpty(jsonResponse) || string.IsNullOrWhiteSpace(jsonResponse) || jsonResponse == "error"))
+                if (!(string.IsNullOrWhiteSpace(xmlResponse) || xmlResponse == "error"))
                 {
                     var file = System.IO.Path.Combine(strRuta, strArchivo);
-                    var response = jsonResponse;
                         // The XML declaration is written first and the raw response is appended
                         // after it, so the response is expected without its own declaration.
                         File.WriteAllText(file, "<?xml version=" + @"""1.0"" encoding=""UTF-8""?>" + System.Environment.NewLine);
                         // Save the raw response
-                        File.AppendAllText(file, response);
+                        File.AppendAllText(file, xmlResponse);
                     
 
                 }
                 else
                 {
-                    dynamic Resolucion = Book.BookHeaderXtraUserControlPrincipal.objDocumentUI;
                     // Both "20.xml" and "_20.xml" names are removed because the stamp file name
                     // may or may not already end in an underscore.
-                    string archivologLocal = Resolucion.RawFieldsHeader["IdComprobanteSF"].Field.Stamp.FileName;
-                    string archivologLocal2 =
-                       System.IO.Path.Combine(strRuta, archivologLocal + "20.xml");
-                    string archivologLocal3 =
-                       System.IO.Path.Combine(strRuta, archivologLocal + "_20.xml");
-                    if (System.IO.File.Exists(archivologLocal2))
-                        System.IO.File.Delete(archivologLocal2);
-                    if (System.IO.File.Exists(archivologLocal3))
-                        System.IO.File.Delete(archivologLocal3);
+                    string nombreSello = Book.BookHeaderXtraUserControlPrincipal.objDocumentUI.RawFieldsHeader["IdComprobanteSF"].Field.Stamp.FileName;
+                    string archivoXml =
+                       System.IO.Path.Combine(strRuta, nombreSello + "20.xml");
+                    string archivoXmlConGuion =
+                       System.IO.Path.Combine(strRuta, nombreSello + "_20.xml");
+                    if (System.IO.File.Exists(archivoXml))
+                        System.IO.File.Delete(archivoXml);
+                    if (System.IO.File.Exists(archivoXmlConGuion))
+                        System.IO.File.Delete(archivoXmlConGuion);
                     return true;
                 }
 
