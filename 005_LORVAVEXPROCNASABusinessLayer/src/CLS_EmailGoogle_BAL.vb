@@ -448,13 +448,13 @@ Public Class CLS_EmailGoogle_BAL
                 .ApplicationName = ApplicationName
             })
 
-            Dim attachFileList2 As List(Of String)
+            Dim attachments As List(Of String)
             ' A Nothing list becomes empty, which sends CreateMessage down its single-part branch.
             ' The new empty CC list passed alongside means no Cc header is written.
-            attachFileList2 = If(attachFileList IsNot Nothing, attachFileList, New List(Of String))
+            attachments = If(attachFileList IsNot Nothing, attachFileList, New List(Of String))
 
             'Create Message
-            Dim gmailMessage As Message = CreateMessage(strFrom, displayNameFrom, toList, strSubject, strMessage, useHtml, highPriority, attachFileList2, New List(Of String))
+            Dim gmailMessage As Message = CreateMessage(strFrom, displayNameFrom, toList, strSubject, strMessage, useHtml, highPriority, attachments, New List(Of String))
 
             'SendMail
             servicee.Users.Messages.Send(gmailMessage, "me").Execute()
@@ -503,11 +503,11 @@ Public Class CLS_EmailGoogle_BAL
             Dim toListCc As List(Of String)
             toListCc = If(strToCc IsNot Nothing, strToCc.ToList, New List(Of String))
 
-            Dim attachFileList2 As List(Of String)
-            attachFileList2 = If(attachFileList IsNot Nothing, attachFileList.ToList, New List(Of String))
+            Dim attachments As List(Of String)
+            attachments = If(attachFileList IsNot Nothing, attachFileList.ToList, New List(Of String))
 
             'Create Message
-            Dim gmailMessage As Message = CreateMessage(strFrom, displayNameFrom, toList, strSubject, strMessage, useHtml, highPriority, attachFileList2, toListCc)
+            Dim gmailMessage As Message = CreateMessage(strFrom, displayNameFrom, toList, strSubject, strMessage, useHtml, highPriority, attachments, toListCc)
 
             'SendMail
             servicee.Users.Messages.Send(gmailMessage, "me").Execute()
@@ -643,7 +643,7 @@ Public Class CLS_EmailGoogle_BAL
 
             Dim toList As New List(Of String) From {ToEmail}
 
-            Dim Msg As Object = CreateMessageWithoutAttachment(FromEmail, DisplayName, toList, Subject, Body)
+            Dim Msg As Message = CreateMessageWithoutAttachment(FromEmail, DisplayName, toList, Subject, Body)
             servicee.Users.Messages.Send(Msg, "me").Execute()
             Sended = True
 
@@ -862,7 +862,7 @@ Public Class CLS_EmailGoogle_BAL
             Dim emails As New List(Of String)
             emails.Add(Email)
 
-            Dim Msg As Object = CreateMessageWithAttachment(DisplayName, emails, Subject, Body, New List(Of String))
+            Dim Msg As Message = CreateMessageWithAttachment(DisplayName, emails, Subject, Body, New List(Of String))
             servicee.Users.Messages.Send(Msg, "me").Execute()
             Sended = True
 
@@ -1007,7 +1007,6 @@ Public Class CLS_EmailGoogle_BAL
 
     Private Function CreateMessages(strFrom As String, displayNameFrom As String, toList As List(Of String), subject As String, body As String) As Message
         Dim textmess As StringBuilder = New StringBuilder
-        Dim str As String = ""
         textmess.AppendLine("To: " & String.Join(", ", toList))
         textmess.AppendLine($"From: {displayNameFrom} <{strFrom}>")
         textmess.AppendLine("Subject: " & subject)
@@ -1015,11 +1014,8 @@ Public Class CLS_EmailGoogle_BAL
         textmess.AppendLine("Content-Type: text/plain; charset=UTF-8")
         textmess.AppendLine()
         textmess.AppendLine(body)
-        str = Convert.ToBase64String(Encoding.UTF8.GetBytes(textmess.ToString())).Replace("+", "-").Replace("/", "_").Replace("=", "")
-        Dim mail As Message = New Message With {
-            .Raw = str
-        }
-        Return mail
+        Dim msg As String = Convert.ToBase64String(Encoding.UTF8.GetBytes(textmess.ToString())).Replace("+", "-").Replace("/", "_").Replace("=", "")
+        Return New Message With {.Raw = msg}
     End Function
 
     Private Function CreateMessage(strFrom As String, displayNameFrom As String, strTo As String, subject As String, body As String, highPriority As Boolean, useHtml As Boolean) As Message
@@ -1041,8 +1037,7 @@ Public Class CLS_EmailGoogle_BAL
         textmess.AppendLine(body)
 
         Dim messageText As String = Convert.ToBase64String(Encoding.UTF8.GetBytes(textmess.ToString())).Replace("+", "-").Replace("/", "_").Replace("=", "")
-        Dim mail As Message = New Message With {.Raw = messageText}
-        Return mail
+        Return New Message With {.Raw = messageText}
 
     End Function
 
