@@ -511,12 +511,12 @@ Public Class CLS_ProductDAO
         Dim eCurrencyTableName = LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.Functions.GetHeaderTableName("eCurrency", Me.ConnectionString)
         Dim CategoryTableName = LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.Functions.GetHeaderTableName("eProductCategory", Me.ConnectionString)
         If Not String.IsNullOrEmpty(MaesterTablename) Then
-            Dim REsult0 = SqlHelper.ExecuteDatatable(String.Format("select A.num_doc as Id, A.{1} as Name, A.{2} as Code, C.{0} as Category, A.ValorUnitario as Price, A.Impuesto as Tax, B.Currency05 as Currency, A.DescripcionLarga as Description ", "Name01", "Descripcion", "Clave") &
+            Dim DATA = SqlHelper.ExecuteDatatable(String.Format("select A.num_doc as Id, A.{1} as Name, A.{2} as Code, C.{0} as Category, A.ValorUnitario as Price, A.Impuesto as Tax, B.Currency05 as Currency, A.DescripcionLarga as Description ", "Name01", "Descripcion", "Clave") &
                                         String.Format("From {0} as A Inner Join " & eCurrencyTableName & " as B on B.num_doc = A.IdMoneda INNER JOIN " & CategoryTableName & " as C on  C.Num_doc = A.IdCategoria where A.num_doc > 0 ORDER BY A.{1}", MaesterTablename, "Descripcion", "Clave"), Me.ConnectionString)
             ' An empty table is turned into Nothing, so callers test for Nothing and not for
             ' Rows.Count.
-            If Not REsult0 Is Nothing AndAlso REsult0.Rows.Count > 0 Then
-                Result = REsult0
+            If Not DATA Is Nothing AndAlso DATA.Rows.Count > 0 Then
+                Result = DATA
             End If
         Else
             Throw New Exception("Product.FindBy: No encontré la tabla de encabezado")
@@ -549,7 +549,6 @@ Public Class CLS_ProductDAO
         If Not CodeList Is Nothing Then
             Dim MaesterTablename = LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.Functions.GetHeaderTableName(BookName, Me.ConnectionString)
             If Not String.IsNullOrEmpty(MaesterTablename) Then
-                Dim BlankProduct As New CLS_ProductInfo
                 Dim MyWhere As New System.Text.StringBuilder
                 Dim MyIn As String = String.Empty
                 For Each Code As String In CodeList
@@ -570,9 +569,9 @@ Public Class CLS_ProductDAO
                 'solo los que que NO estan borrados
                 If (MyWhere.ToString.Trim <> "") Then MyWhere.Append(" and ")
                 MyWhere.Append("num_doc > 0")
-                Dim REsult0 = SqlHelper.ExecuteDatatable(String.Format("select {2} from {0} where {1} ", MaesterTablename, MyWhere, "Clave"), Me.ConnectionString)
-                If (Not REsult0 Is Nothing) AndAlso (REsult0.Rows.Count > 0) Then
-                    For Each Row As DataRow In REsult0.Rows
+                Dim DATA = SqlHelper.ExecuteDatatable(String.Format("select {2} from {0} where {1} ", MaesterTablename, MyWhere, "Clave"), Me.ConnectionString)
+                If (Not DATA Is Nothing) AndAlso (DATA.Rows.Count > 0) Then
+                    For Each Row As DataRow In DATA.Rows
                         ' Only Code is set on these objects, and it is taken without Trim,
                         ' unlike GetEntityObject. Padded values keep their trailing spaces
                         ' here.
@@ -598,7 +597,6 @@ Public Class CLS_ProductDAO
             ' The table name is looked up on the database of the ConnectionString parameter, the
             ' same one the statement below runs on.
             Dim MaesterTablename = CLS_MAESTRA.GetHeaderTableName(BookName)
-            Dim CLS_ProductInfo As New LORVAVEX.MINETRA.CoreFoundation.eBOOK.EntityObjects.DefaultBooks.CLS_ProductInfo
             If Not String.IsNullOrEmpty(MaesterTablename) Then
                 Dim MySQl As New System.Text.StringBuilder
 
