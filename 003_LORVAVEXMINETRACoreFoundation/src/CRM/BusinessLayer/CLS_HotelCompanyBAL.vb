@@ -157,8 +157,8 @@ Public Class CLS_HotelCompanyBAL
 
             ' Single quotes are doubled so key values cannot end the filter literals early.
             Dim fila As Object = Await be.GetBookRowsAsync(idLibro, String.Format("clave = '{0}' and typtab ='{1}'",
-                                                                                  Company.CveCia.ToString().Replace("'", "''"),
-                                                                                  Company.TypTab.ToString().Replace("'", "''")), "")
+                                                                                  Company.CveCia.Replace("'", "''"),
+                                                                                  Company.TypTab.Replace("'", "''")), "")
 
             Dim Campos As New List(Of Hashtable)
             Dim CamposCve As New List(Of Hashtable)
@@ -208,8 +208,8 @@ Public Class CLS_HotelCompanyBAL
             ' Because of the status73 = 'A' condition, an inactive row with the same key is not
             ' found, and a new row is created beside it.
             Dim fila As Object = Await be.GetBookRowsAsync(idLibro, String.Format("cvecia73 = '{0}' and typtab73 ='{1}' and status73 = 'A'",
-                                                                                  Company.CveCia.ToString().Replace("'", "''"),
-                                                                                  Company.TypTab.ToString().Replace("'", "''")), "")
+                                                                                  Company.CveCia.Replace("'", "''"),
+                                                                                  Company.TypTab.Replace("'", "''")), "")
 
             Dim Campos As New List(Of Hashtable)
             Dim CamposCve As New List(Of Hashtable)

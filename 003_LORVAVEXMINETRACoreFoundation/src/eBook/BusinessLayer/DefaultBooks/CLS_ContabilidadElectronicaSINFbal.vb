@@ -200,8 +200,7 @@ Namespace eBook.BusinessLayer.DefaultBooks
             Dim sql As StringBuilder = New StringBuilder
             sql.AppendFormat("SELECT NUM_DOC FROM {0} ", headerTableName)
             sql.Append("WHERE UUID=@UUID AND NUM_DOC >0")
-            Dim dt As DataTable = New DataTable
-            dt = EjecutarConsultaParametrizada(sql.ToString, GuardataStringConexion, New SqlParameter("@UUID", UUID)) 'Obtner Id de Guardata
+            Dim dt As DataTable = EjecutarConsultaParametrizada(sql.ToString, GuardataStringConexion, New SqlParameter("@UUID", UUID)) 'Obtner Id de Guardata
             If Not dt Is Nothing Then
                If dt.Rows.Count > 0 Then
                   ' NUM_DOC comes back as text and is converted to the Integer return type, so
@@ -251,7 +250,6 @@ Namespace eBook.BusinessLayer.DefaultBooks
             ' break, then " IDGUARDATA=125  WHERE NUM_DOC=40 ".
             Sql.AppendFormat("WHERE NUM_DOC={0} ", IdEpoliza)
 
-            Dim dTable As New DataTable
             'Actualizamos el valor de IdGuardata
             SqlHelper.ExecuteNonQuery(Sql.ToString, LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
          Catch ex As Exception
