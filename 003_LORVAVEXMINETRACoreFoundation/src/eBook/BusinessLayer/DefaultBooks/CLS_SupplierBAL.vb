@@ -143,7 +143,6 @@ Namespace eBOOK.BusinessLayer.DefaultBooks
                     ' The Id returned by Save is kept on the object so callers can link the
                     ' subset, as GetOrCreateDefaultIntegrador does with its Id and Title.
                     l_SubsetInfo.Id = l_SubsetBAL.Save(l_SubsetInfo)
-                    l_SubsetInfo = l_SubsetInfo
                 End If
             End If
             Return l_SubsetInfo
@@ -202,9 +201,9 @@ Namespace eBOOK.BusinessLayer.DefaultBooks
 
                         ' A tab is added only when none exists for this book and configuration, so
                         ' repeated runs do not stack duplicates.
-                        Dim lEliminarPestanas As List(Of CLS_IntegradorPestanasInfo) = l_IntegradorPestanasBAL.FindBy(l_IntegradorPestanasInfoFilter)
+                        Dim l_ExistingPestanas As List(Of CLS_IntegradorPestanasInfo) = l_IntegradorPestanasBAL.FindBy(l_IntegradorPestanasInfoFilter)
 
-                        If lEliminarPestanas Is Nothing OrElse lEliminarPestanas.Count <= 0 Then
+                        If l_ExistingPestanas Is Nothing OrElse l_ExistingPestanas.Count <= 0 Then
 
                             ' The search filter object is reused as the record to save. BookId and
                             ' IdConfiguracion already hold these values from the search.
@@ -1273,22 +1272,22 @@ Namespace eBOOK.BusinessLayer.DefaultBooks
                 Dim l_Book As New CLS_Book
                 Dim l_BookInfo = l_Book.GetBook(BookName)
                 ' Only FieldName, SectionType and TemplateId are set on the filter object.
-                Dim TemplateFiel = CLS_Template_Fields.FindBy(New CLS_Template_Fields() With {.FieldName = "CveCtaContable", .SectionType = "E", .TemplateId = l_BookInfo.TemplateId})
-                If TemplateFiel IsNot Nothing AndAlso TemplateFiel.Count > 0 Then
-                    Dim fiel = TemplateFiel(0)
+                Dim l_FoundFields = CLS_Template_Fields.FindBy(New CLS_Template_Fields() With {.FieldName = "CveCtaContable", .SectionType = "E", .TemplateId = l_BookInfo.TemplateId})
+                If l_FoundFields IsNot Nothing AndAlso l_FoundFields.Count > 0 Then
+                    Dim fiel = l_FoundFields(0)
                     fiel.Hide = True
                     fiel.Save()
                 End If
-                TemplateFiel = CLS_Template_Fields.FindBy(New CLS_Template_Fields() With {.FieldName = "cxpFormaPago", .SectionType = "E", .TemplateId = l_BookInfo.TemplateId})
-                If TemplateFiel IsNot Nothing AndAlso TemplateFiel.Count > 0 Then
-                    Dim fiel = TemplateFiel(0)
+                l_FoundFields = CLS_Template_Fields.FindBy(New CLS_Template_Fields() With {.FieldName = "cxpFormaPago", .SectionType = "E", .TemplateId = l_BookInfo.TemplateId})
+                If l_FoundFields IsNot Nothing AndAlso l_FoundFields.Count > 0 Then
+                    Dim fiel = l_FoundFields(0)
                     fiel.Hide = True
                     fiel.Save()
                 End If
 
-                TemplateFiel = CLS_Template_Fields.FindBy(New CLS_Template_Fields() With {.FieldName = "UsoCFDI", .SectionType = "E", .TemplateId = l_BookInfo.TemplateId})
-                If TemplateFiel IsNot Nothing AndAlso TemplateFiel.Count > 0 Then
-                    Dim fiel = TemplateFiel(0)
+                l_FoundFields = CLS_Template_Fields.FindBy(New CLS_Template_Fields() With {.FieldName = "UsoCFDI", .SectionType = "E", .TemplateId = l_BookInfo.TemplateId})
+                If l_FoundFields IsNot Nothing AndAlso l_FoundFields.Count > 0 Then
+                    Dim fiel = l_FoundFields(0)
                     fiel.Hide = True
                     fiel.Save()
                 End If
@@ -1448,12 +1447,12 @@ Namespace eBOOK.BusinessLayer.DefaultBooks
         ''' </summary>
         Public Shared Function GetSupplierHelpConfiguration() As Integer
             Try
-                Dim l_Supplier As CLS_Book
-                l_Supplier = New CLS_Book
+                Dim l_Book As CLS_Book
+                l_Book = New CLS_Book
 
-                Dim l_SupplierInfo = l_Supplier.GetBook(BookName)
+                Dim l_BookInfo = l_Book.GetBook(BookName)
 
-                If l_SupplierInfo.Id > 0 Then
+                If l_BookInfo.Id > 0 Then
                     Dim l_HelpBAL As CLS_HELP = New CLS_HELP
                     Dim l_HelpFilter As New CLS_TabEstInfo
 
@@ -1476,10 +1475,10 @@ Namespace eBOOK.BusinessLayer.DefaultBooks
                         l_HelpFilter.Field2 = "NombreComercial"
                         ' The code combines a fixed prefix with the book id. For example, book Id
                         ' 12 gives "AF4-12".
-                        l_HelpFilter.Code = String.Format("AF4-{0}", l_SupplierInfo.Id.ToString)
+                        l_HelpFilter.Code = String.Format("AF4-{0}", l_BookInfo.Id.ToString)
                         l_HelpFilter.Header1 = "Clave"
                         l_HelpFilter.Header2 = "NombreComercial"
-                        l_HelpFilter.TableName = l_SupplierInfo.HeaderTableName
+                        l_HelpFilter.TableName = l_BookInfo.HeaderTableName
                         Return l_HelpBAL.Save(l_HelpFilter)
                     End If
                 End If
