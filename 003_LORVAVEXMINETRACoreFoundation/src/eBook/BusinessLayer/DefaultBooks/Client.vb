@@ -79,19 +79,19 @@ Namespace eBOOK.BusinessLayer.DefaultBooks
                 Dim bookBAL As New CoreFoundation.eBook.BusinessLayer.CLS_Book
                 Dim bookInfo As CoreFoundation.eBook.EntityObjects.CLS_BookInfo = bookBAL.GetBook(Client.BookName)
 
-                Dim paisField As New CoreFoundation.eBook.BusinessLayer.CLS_Template_Fields
-                paisField.FieldName = "IdPais"
-                paisField.SectionType = "E"
-                paisField.TemplateId = bookInfo.TemplateId
+                Dim templateField As New CoreFoundation.eBook.BusinessLayer.CLS_Template_Fields
+                templateField.FieldName = "IdPais"
+                templateField.SectionType = "E"
+                templateField.TemplateId = bookInfo.TemplateId
 
-                Dim templateFieldBAL As CLS_Template_Field_Collection = CoreFoundation.eBook.BusinessLayer.CLS_Template_Fields.FindBy(paisField)
+                Dim templateFields As CLS_Template_Field_Collection = CoreFoundation.eBook.BusinessLayer.CLS_Template_Fields.FindBy(templateField)
                 ' A missing field, or a Nothing or empty result, is skipped silently, and only the
                 ' first match is updated.
-                If IsNothing(templateFieldBAL) = False AndAlso templateFieldBAL.Count > 0 Then
-                    paisField = templateFieldBAL(0)
-                    If paisField.HelpId = 0 Then
-                        paisField.HelpId = paisHelpId
-                        paisField.Save()
+                If IsNothing(templateFields) = False AndAlso templateFields.Count > 0 Then
+                    templateField = templateFields(0)
+                    If templateField.HelpId = 0 Then
+                        templateField.HelpId = paisHelpId
+                        templateField.Save()
                     End If
                 End If
 
@@ -99,21 +99,21 @@ Namespace eBOOK.BusinessLayer.DefaultBooks
 
                 ' The same variable is reused for a fresh search object for IdEstado. The object
                 ' holding the IdPais result is not modified again.
-                paisField = New CoreFoundation.eBook.BusinessLayer.CLS_Template_Fields
-                paisField.FieldName = "IdEstado"
-                paisField.SectionType = "E"
-                paisField.TemplateId = bookInfo.TemplateId
-                templateFieldBAL = CoreFoundation.eBook.BusinessLayer.CLS_Template_Fields.FindBy(paisField)
-                If IsNothing(templateFieldBAL) = False AndAlso templateFieldBAL.Count > 0 Then
-                    paisField = templateFieldBAL(0)
-                    If paisField.HelpId = 0 Then
+                templateField = New CoreFoundation.eBook.BusinessLayer.CLS_Template_Fields
+                templateField.FieldName = "IdEstado"
+                templateField.SectionType = "E"
+                templateField.TemplateId = bookInfo.TemplateId
+                templateFields = CoreFoundation.eBook.BusinessLayer.CLS_Template_Fields.FindBy(templateField)
+                If IsNothing(templateFields) = False AndAlso templateFields.Count > 0 Then
+                    templateField = templateFields(0)
+                    If templateField.HelpId = 0 Then
                         ' IdEstado is tied to IdPais so the state help is filtered by the chosen
                         ' country. The filter column is the country-id column of the state table.
                         ' The IdPais help is set up first so the parent exists.
-                        paisField.ParentField = "IdPais"
-                        paisField.FilterField = CoreFoundation.eBOOK.DataLayer.DefaultBooks.State.CountryIdField
-                        paisField.HelpId = estadoHelpId
-                        paisField.Save()
+                        templateField.ParentField = "IdPais"
+                        templateField.FilterField = CoreFoundation.eBOOK.DataLayer.DefaultBooks.State.CountryIdField
+                        templateField.HelpId = estadoHelpId
+                        templateField.Save()
                     End If
                 End If
             Catch ex As Exception
@@ -253,10 +253,8 @@ Namespace eBOOK.BusinessLayer.DefaultBooks
         ''' name arguments.
         ''' </summary>
         Public Function GetBindingTable(ByVal FieldName As String) As Integer
-            Dim BindingTable As Integer
             Dim help As New CLS_TAB_EST
-            BindingTable = help.GetBindingId(BookName, FieldName, FieldName)
-            Return BindingTable
+            Return help.GetBindingId(BookName, FieldName, FieldName)
         End Function
 
         ''' <summary>
@@ -1418,13 +1416,13 @@ Namespace eBOOK.BusinessLayer.DefaultBooks
         ''' </summary>
         Public Function GetOrCreateDefaultIntegrador() As CLS_IntegradorConfigInfo
             Dim integrador As CLS_IntegradorConfigInfo = Nothing
-            Dim bookBAL As New CLS_IntegradorConfigBAL
-            Dim integradorBAL As CLS_IntegradorConfigInfo = bookBAL.GetEntityObject(m_DefaultIntegradorCode)
-            If IsNothing(integradorBAL) = False AndAlso integradorBAL.Id > 0 Then
-                integrador = integradorBAL
+            Dim integradorConfigBAL As New CLS_IntegradorConfigBAL
+            Dim integradorInfo As CLS_IntegradorConfigInfo = integradorConfigBAL.GetEntityObject(m_DefaultIntegradorCode)
+            If IsNothing(integradorInfo) = False AndAlso integradorInfo.Id > 0 Then
+                integrador = integradorInfo
             Else
-                Dim bookBAL2 As New CLS_Book
-                Dim bookId As Integer = bookBAL2.GetId(Client.BookName)
+                Dim bookBAL As New CLS_Book
+                Dim bookId As Integer = bookBAL.GetId(Client.BookName)
 
                 If bookId > 0 Then
                     ' The schedule has to exist before the integrador is saved, because its Id is
@@ -1434,44 +1432,44 @@ Namespace eBOOK.BusinessLayer.DefaultBooks
 
                     ' An object returned with Id <= 0 is reused and filled in. A new instance is
                     ' created only when the lookup returned Nothing.
-                    If IsNothing(integradorBAL) = True Then
-                        integradorBAL = New CLS_IntegradorConfigInfo
+                    If IsNothing(integradorInfo) = True Then
+                        integradorInfo = New CLS_IntegradorConfigInfo
                     End If
-                    integradorBAL.BookId = bookId
-                    integradorBAL.Clave = m_DefaultIntegradorCode
-                    integradorBAL.Descripcion = "Integrador default del sistema para ver los clientes."
-                    integradorBAL.Nombre = "Integrador Clientes"
-                    integradorBAL.ScheduleId = If(scheduleInfo Is Nothing, 0, scheduleInfo.Id)
-                    integradorBAL.UsarAgenda = True
+                    integradorInfo.BookId = bookId
+                    integradorInfo.Clave = m_DefaultIntegradorCode
+                    integradorInfo.Descripcion = "Integrador default del sistema para ver los clientes."
+                    integradorInfo.Nombre = "Integrador Clientes"
+                    integradorInfo.ScheduleId = If(scheduleInfo Is Nothing, 0, scheduleInfo.Id)
+                    integradorInfo.UsarAgenda = True
                     ' Saving here assigns the Id, and both the subset link and the contacts tab
                     ' below need that Id. Keep this Save ahead of them.
-                    integradorBAL.Id = bookBAL.Save(integradorBAL)
+                    integradorInfo.Id = integradorConfigBAL.Save(integradorInfo)
 
                     Dim permisosSubconjutoInfo As CLS_SubsetInfo = GetOrCreateDefaultSubset()
                     'Primero tenemos que dar de alta los permisos para todos los Subconjuntos.
                     Dim subconjuntoIntegradorBAL As New CLS_SubConjuntosIntegradorBAL()
                     Dim subconjuntoIntegradorInfo As New CLS_SubConjuntosIntegradorInfo()
-                    subconjuntoIntegradorInfo.IntegradorId = integradorBAL.Id
+                    subconjuntoIntegradorInfo.IntegradorId = integradorInfo.Id
                     subconjuntoIntegradorInfo.SubconjuntoId = permisosSubconjutoInfo.Id
                     subconjuntoIntegradorInfo.SubconjuntoName = permisosSubconjutoInfo.Title
                     subconjuntoIntegradorBAL.Save(subconjuntoIntegradorInfo)
 
                     ' The contacts tab is added only when the "eEndUser" book exists. Without that
                     ' book, the integrador is still returned, just without the tab.
-                    Dim userBookId As Integer = bookBAL2.GetId("eEndUser")
+                    Dim userBookId As Integer = bookBAL.GetId("eEndUser")
 
                     If userBookId > 0 Then
                         Dim integradorPestanaBAL As New CLS_IntegradorPestanasBAL
                         Dim integradorPestanaInfo As New CLS_IntegradorPestanasInfo
                         integradorPestanaInfo.BookId = userBookId
-                        integradorPestanaInfo.IdConfiguracion = integradorBAL.Id
+                        integradorPestanaInfo.IdConfiguracion = integradorInfo.Id
                         ' Searching by BookId and IdConfiguracion before saving means a rerun does
                         ' not add a second "Contactos" tab to the same integrador.
                         Dim PestanasExistentes As List(Of CLS_IntegradorPestanasInfo) = integradorPestanaBAL.FindBy(integradorPestanaInfo)
 
                         If IsNothing(PestanasExistentes) = True OrElse PestanasExistentes.Count <= 0 Then
                             integradorPestanaInfo.BookId = userBookId
-                            integradorPestanaInfo.IdConfiguracion = integradorBAL.Id
+                            integradorPestanaInfo.IdConfiguracion = integradorInfo.Id
                             integradorPestanaInfo.OrderIndex = 1
                             integradorPestanaInfo.PageDescription = "Pestaña de creación de contactos de los clientes."
                             integradorPestanaInfo.PageName = "Contactos"
@@ -1482,7 +1480,7 @@ Namespace eBOOK.BusinessLayer.DefaultBooks
                             integradorPestanaBAL.Save(integradorPestanaInfo)
                         End If
                     End If
-                    integrador = integradorBAL
+                    integrador = integradorInfo
                 End If
             End If
             Return integrador
@@ -1495,25 +1493,25 @@ Namespace eBOOK.BusinessLayer.DefaultBooks
         ''' </summary>
         Public Function GetOrCreateDefaultSchedule() As CLS_ScheduleConfigInfo
             Dim schedule As CLS_ScheduleConfigInfo = Nothing
-            Dim bookBAL As New CLS_ScheduleConfigBAL
-            Dim scheduleBAL As CLS_ScheduleConfigInfo = bookBAL.GetScheduleConfig(m_DefaultScheduleCode)
-            If IsNothing(scheduleBAL) = False Then
-                schedule = scheduleBAL
+            Dim scheduleConfigBAL As New CLS_ScheduleConfigBAL
+            Dim scheduleInfo As CLS_ScheduleConfigInfo = scheduleConfigBAL.GetScheduleConfig(m_DefaultScheduleCode)
+            If IsNothing(scheduleInfo) = False Then
+                schedule = scheduleInfo
             Else
-                Dim bookBAL2 As New CLS_Book
-                Dim bookId As Integer = bookBAL2.GetId("Agenda_Sistema")
+                Dim bookBAL As New CLS_Book
+                Dim bookId As Integer = bookBAL.GetId("Agenda_Sistema")
                 If bookId > 0 Then
-                    scheduleBAL = New CLS_ScheduleConfigInfo
-                    scheduleBAL.BookId = bookId
-                    scheduleBAL.Code = m_DefaultScheduleCode
-                    scheduleBAL.Description = "Agenda que permite llevar los seguimientos a los clientes."
+                    scheduleInfo = New CLS_ScheduleConfigInfo
+                    scheduleInfo.BookId = bookId
+                    scheduleInfo.Code = m_DefaultScheduleCode
+                    scheduleInfo.Description = "Agenda que permite llevar los seguimientos a los clientes."
                     ' This may create the "AYUDA-Empresas" help as a side effect. The value is 0
                     ' when the client book is not registered yet.
-                    scheduleBAL.Help1Id = GetOrCreateHelp()
-                    scheduleBAL.Name = "Seguimiento a Clientes"
-                    scheduleBAL.EsAvanzada = "N"
-                    scheduleBAL.Id = bookBAL.Save(scheduleBAL)
-                    schedule = scheduleBAL
+                    scheduleInfo.Help1Id = GetOrCreateHelp()
+                    scheduleInfo.Name = "Seguimiento a Clientes"
+                    scheduleInfo.EsAvanzada = "N"
+                    scheduleInfo.Id = scheduleConfigBAL.Save(scheduleInfo)
+                    schedule = scheduleInfo
                 End If
             End If
             Return schedule
@@ -1525,26 +1523,26 @@ Namespace eBOOK.BusinessLayer.DefaultBooks
         ''' </summary>
         Public Function GetOrCreateDefaultSubset() As CLS_SubsetInfo
             Dim subset As CLS_SubsetInfo = Nothing
-            Dim bookBAL As New CLS_SubSet
-            Dim subsetBAL As CLS_SubsetInfo = bookBAL.GetSubSetConfiguration(m_DefaultSubsetCode)
-            If IsNothing(subsetBAL) = False Then
-                subset = subsetBAL
+            Dim subsetBAL As New CLS_SubSet
+            Dim subsetInfo As CLS_SubsetInfo = subsetBAL.GetSubSetConfiguration(m_DefaultSubsetCode)
+            If IsNothing(subsetInfo) = False Then
+                subset = subsetInfo
             Else
-                Dim bookBAL2 As New CLS_Book
-                Dim bookId As Integer = bookBAL2.GetId(Client.BookName)
+                Dim bookBAL As New CLS_Book
+                Dim bookId As Integer = bookBAL.GetId(Client.BookName)
                 If bookId > 0 Then
-                    subsetBAL = New CLS_SubsetInfo
-                    subsetBAL.AllowEdit = True
-                    subsetBAL.AllowNew = True
-                    subsetBAL.Code = m_DefaultSubsetCode
-                    subsetBAL.DisplayEmailButton = True
-                    subsetBAL.DisplayExcelButton = True
-                    subsetBAL.DisplayPreviewButton = True
-                    subsetBAL.SourceId = bookId
-                    subsetBAL.SourceType = CLS_SubsetInfo.eSubSetSourceType.book
-                    subsetBAL.Title = "Todos los Clientes"
-                    subsetBAL.Id = bookBAL.Save(subsetBAL)
-                    subset = subsetBAL
+                    subsetInfo = New CLS_SubsetInfo
+                    subsetInfo.AllowEdit = True
+                    subsetInfo.AllowNew = True
+                    subsetInfo.Code = m_DefaultSubsetCode
+                    subsetInfo.DisplayEmailButton = True
+                    subsetInfo.DisplayExcelButton = True
+                    subsetInfo.DisplayPreviewButton = True
+                    subsetInfo.SourceId = bookId
+                    subsetInfo.SourceType = CLS_SubsetInfo.eSubSetSourceType.book
+                    subsetInfo.Title = "Todos los Clientes"
+                    subsetInfo.Id = subsetBAL.Save(subsetInfo)
+                    subset = subsetInfo
                 End If
             End If
             Return subset
@@ -1570,9 +1568,9 @@ Namespace eBOOK.BusinessLayer.DefaultBooks
                    .TemplateId = bookInfo.TemplateId
                    }
 
-                Dim templateFieldBAL As CLS_Template_Field_Collection = CoreFoundation.eBook.BusinessLayer.CLS_Template_Fields.FindBy(field)
-                If IsNothing(templateFieldBAL) = False AndAlso templateFieldBAL.Count > 0 Then
-                    field = templateFieldBAL(0)
+                Dim cveCtaContableFields As CLS_Template_Field_Collection = CoreFoundation.eBook.BusinessLayer.CLS_Template_Fields.FindBy(field)
+                If IsNothing(cveCtaContableFields) = False AndAlso cveCtaContableFields.Count > 0 Then
+                    field = cveCtaContableFields(0)
                     field.Hide = True
                     field.Save()
                 End If
@@ -1584,9 +1582,9 @@ Namespace eBOOK.BusinessLayer.DefaultBooks
                    .TemplateId = bookInfo.TemplateId
                    }
 
-                Dim templateFieldBAL2 As CLS_Template_Field_Collection = CoreFoundation.eBook.BusinessLayer.CLS_Template_Fields.FindBy(fieldCXPFormaPago)
-                If IsNothing(templateFieldBAL2) = False AndAlso templateFieldBAL2.Count > 0 Then
-                    fieldCXPFormaPago = templateFieldBAL2(0)
+                Dim formaPagoFields As CLS_Template_Field_Collection = CoreFoundation.eBook.BusinessLayer.CLS_Template_Fields.FindBy(fieldCXPFormaPago)
+                If IsNothing(formaPagoFields) = False AndAlso formaPagoFields.Count > 0 Then
+                    fieldCXPFormaPago = formaPagoFields(0)
                     fieldCXPFormaPago.Hide = True
                     fieldCXPFormaPago.Save()
                 End If
@@ -1598,9 +1596,9 @@ Namespace eBOOK.BusinessLayer.DefaultBooks
                    .TemplateId = bookInfo.TemplateId
                    }
 
-                Dim templateFieldBAL3 As CLS_Template_Field_Collection = CoreFoundation.eBook.BusinessLayer.CLS_Template_Fields.FindBy(fieldUsoCFDI)
-                If IsNothing(templateFieldBAL3) = False AndAlso templateFieldBAL3.Count > 0 Then
-                    fieldUsoCFDI = templateFieldBAL3(0)
+                Dim usoCfdiFields As CLS_Template_Field_Collection = CoreFoundation.eBook.BusinessLayer.CLS_Template_Fields.FindBy(fieldUsoCFDI)
+                If IsNothing(usoCfdiFields) = False AndAlso usoCfdiFields.Count > 0 Then
+                    fieldUsoCFDI = usoCfdiFields(0)
                     fieldUsoCFDI.Hide = True
                     fieldUsoCFDI.Save()
                 End If
