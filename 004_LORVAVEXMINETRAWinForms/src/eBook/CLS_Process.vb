@@ -45,7 +45,7 @@ Public Class CLS_Process
                             End If
 
                             Dim arParameters() As String = ProcessInfo.ExeParameters.Split(" ")
-                            sParameters = LORVAVEX.PROCNASA.GLOBAL.gUsuario.Login & " " & LORVAVEX.PROCNASA.GLOBAL.gUsuario.Password & " " & arParameters(2).ToString().Trim() & " " & SessId
+                            sParameters = LORVAVEX.PROCNASA.GLOBAL.gUsuario.Login & " " & LORVAVEX.PROCNASA.GLOBAL.gUsuario.Password & " " & arParameters(2).Trim() & " " & SessId
                         End If
 
                         If ProcessInfo.ExeFullPath.Contains("\") Then
@@ -275,7 +275,7 @@ Public Class CLS_Process
 
                             Case CoreFoundation.Estuder.EntityObjects.CLS_OptionTypeInfo.eMinetraElement.Integrador2
 
-                                Dim m_Sesionid As Integer = 0
+                                Dim idRegistro As Integer = 0
                                 Dim flagHasRowId As Boolean = False
 
                                 If ParameterValues IsNot Nothing Then
@@ -285,7 +285,7 @@ Public Class CLS_Process
 
                                             Try
                                                 flagHasRowId = True
-                                                m_Sesionid = ParameterValues.Item(Str_Row)
+                                                idRegistro = ParameterValues.Item(Str_Row)
 
                                             Catch ex As Exception
 
@@ -297,11 +297,11 @@ Public Class CLS_Process
 
                                 If flagHasRowId Then
 
-                                    If m_Sesionid <= 0 Then
-                                        Throw New Exception(String.Format("El registro con el folio [{0}] no es válido.", m_Sesionid))
+                                    If idRegistro <= 0 Then
+                                        Throw New Exception(String.Format("El registro con el folio [{0}] no es válido.", idRegistro))
                                     End If
 
-                                    eBookElement.ExecuteIntegrador2(ProcessInfo.OptionTypeId, m_Sesionid)
+                                    eBookElement.ExecuteIntegrador2(ProcessInfo.OptionTypeId, idRegistro)
 
                                 Else
                                     eBookElement.ExecuteIntegrador2(ProcessInfo.OptionTypeId)
@@ -403,7 +403,7 @@ Public Class CLS_Process
                 End If
 
                 Dim arParameters() As String = ProcessInfo.ExeParameters.Split(" ")
-                sParameters = String.Format("{0} {1} {2} {3}", LORVAVEX.PROCNASA.GLOBAL.gUsuario.Login, LORVAVEX.PROCNASA.GLOBAL.gUsuario.Password, arParameters(2).ToString().Trim(), SessId)
+                sParameters = String.Format("{0} {1} {2} {3}", LORVAVEX.PROCNASA.GLOBAL.gUsuario.Login, LORVAVEX.PROCNASA.GLOBAL.gUsuario.Password, arParameters(2).Trim(), SessId)
             End If
 
             Dim fName As String = IO.Path.GetFileName(ProcessInfo.ExeFullPath)

@@ -57,10 +57,8 @@ Public Class CLS_UserPermitions
                 End If
             Next
             For Each MODULO1 In modulos_Nivel1
-                Dim idPadreModulo As Integer = MODULO1.Item1
-                Dim Nombredeseccion As String = MODULO1.Item3
-                seccion_Modulo = Nombredeseccion
-                Dim idPadreBuscado As Integer = idPadreModulo
+                seccion_Modulo = MODULO1.Item3
+                Dim idPadreBuscado As Integer = MODULO1.Item1
                 For Each HIJO As DataRow In dtMenuGeneral.Rows
                     'Capturo todos los nodeos con IDPARENT00 = MODULO.ID 
                     Dim idPadreHijo As Integer = Convert.ToInt32(HIJO("IDPADRE00"))
@@ -104,7 +102,7 @@ Public Class CLS_UserPermitions
                     For Each Nivel2_que_tieneHijos In listaHijos_Nivel3As_Nivel2
                         Dim idNivel3 As Integer = Nivel2_que_tieneHijos.Item1
                         Dim optionNivel3 As String = Nivel2_que_tieneHijos.Item2
-                        Dim m2 As String = Nivel2_que_tieneHijos.Item3
+                        Dim modulo3 As String = Nivel2_que_tieneHijos.Item3
                         'AQUI DEBE BUSCAR SI EL NIVEL3 TIENE HIJOS
                         Dim TieneHijos As Boolean = False
                         For Each HIJO As DataRow In dtMenuGeneral.Rows
@@ -132,7 +130,7 @@ Public Class CLS_UserPermitions
 
                         'AQUI EVALUA SI; El nodo no tiene hijos, añádelo a nivel3
                         If TieneHijos = False Then
-                            nivel3.Add((idNivel3, optionNivel3, m2))
+                            nivel3.Add((idNivel3, optionNivel3, modulo3))
                         End If
                     Next
 
@@ -146,7 +144,7 @@ Public Class CLS_UserPermitions
                     For Each Nivel3_que_tieneHijos In sonDelNivel3_y_modulo
                         Dim idNivel4 As Integer = Nivel3_que_tieneHijos.Item1
                         Dim optionNivel4 As String = Nivel3_que_tieneHijos.Item2
-                        Dim modulo_3 As String = Nivel3_que_tieneHijos.Item3
+                        Dim modulo4 As String = Nivel3_que_tieneHijos.Item3
 
                         'AQUI DEBE BUSCAR SI EL NIVEL4 TIENE HIJOS
                         Dim TieneHijos As Boolean = False
@@ -179,7 +177,7 @@ Public Class CLS_UserPermitions
 
                         'AQUI EVALUA SI; El nodo no tiene hijos, añádelo a nivel3
                         If TieneHijos = False Then
-                            nivel3.Add((idNivel4, optionNivel4, modulo_3))
+                            nivel3.Add((idNivel4, optionNivel4, modulo4))
 
                         End If
 
@@ -202,8 +200,7 @@ Public Class CLS_UserPermitions
                         Dim idOpcion = Convert.ToInt32(Menu("ID"))
                         Dim opcionModulo As String = Menu("OPCION00").ToString()
                         Dim claves As String = Menu("CLAVES00").ToString()
-                        Dim seccionModulo As String = seccion
-                        ListaOrdenamientodeOpciones.Add((idOpcion, seccionModulo, opcionModulo, claves))
+                        ListaOrdenamientodeOpciones.Add((idOpcion, seccion, opcionModulo, claves))
                     End If
                 Next
             Next
@@ -297,7 +294,7 @@ Public Class CLS_UserPermitions
                 Dim c3 As Integer = 2 ' columnas para insertar opciones fijo
                 '(Valor_Anterior = nombre de la seccion)
                 Dim Valor_Anterior As String = Nothing
-                Dim Variable_bandera As Boolean = True
+                Dim colorearGris As Boolean = True
                 Dim Color_Defecto As XLColor = Nothing
 
                 For Each Lista_Opciones In ListaOrdenamientodeOpciones
@@ -306,25 +303,24 @@ Public Class CLS_UserPermitions
                     ' grey.
                     If Not Lista_Opciones.Item2 = Valor_Anterior Then
                         'Si es verdadero colorear gris si es falso blanco
-                        If Variable_bandera Then
+                        If colorearGris Then
                             Color_Defecto = XLColor.FromArgb(194, 194, 194) 'gris
                         Else
                             Color_Defecto = XLColor.FromArgb(255, 255, 255) 'blanco
                         End If
-                        'cambiamos la Variable_bandera
-                        Variable_bandera = Not Variable_bandera
+                        'cambiamos colorearGris
+                        colorearGris = Not colorearGris
                         hb_asoc_title.Cell(c1, c3).Value = Lista_Opciones.Item2
                         hb_asoc_title.Cell(c1, c3).Style.Fill.BackgroundColor = Color_Defecto
                     End If
 
-                    Dim fila = c2
                     hb_asoc_title.Cell(c2, c3).Value = Lista_Opciones.Item3
                     hb_asoc_title.Cell(c2, c3).Style.Alignment.SetTextRotation(90)
                     hb_asoc_title.Cell(c2, c3).Style.Fill.BackgroundColor = Color_Defecto
                     ' Pintar toda la columna
                     hb_asoc_title.Column(c3).Style.Fill.BackgroundColor = Color_Defecto
                     'agrega la celda con datos a la lista.
-                    lista_de_celdas_insertadas_numero_de_celda.Add((Lista_Opciones.Item1, fila, c3))
+                    lista_de_celdas_insertadas_numero_de_celda.Add((Lista_Opciones.Item1, c2, c3))
                     c3 = c3 + 1
 
                     Valor_Anterior = Lista_Opciones.Item2
@@ -355,8 +351,7 @@ Public Class CLS_UserPermitions
 
                     For Each recuperacion_de_Opciones_Insertar In listaSelecciondeOpcionesporPermiso
                         Dim Recuperando_opciones_seleccionadas_por_usuario_Id_modulo As Integer
-                        Dim ids As Integer = recuperacion_de_Opciones_Insertar.Item1
-                        Recuperando_opciones_seleccionadas_por_usuario_Id_modulo = ids
+                        Recuperando_opciones_seleccionadas_por_usuario_Id_modulo = recuperacion_de_Opciones_Insertar.Item1
 
                         ' Every ID reaching this point passed the filter in
                         ' SelecciondeOpcionesporPermiso against ListaOrdenamientodeOpciones, and
@@ -400,8 +395,7 @@ Public Class CLS_UserPermitions
                         ' Rows are written only when the column exists. The row counter advances
                         ' only here, so no blank rows appear.
                         If dtUSUARIOS.Columns.Contains("inicpw") Then
-                            Dim inicpwValue As String = filaUsuario("inicpw").ToString()
-                            usuario = inicpwValue
+                            usuario = filaUsuario("inicpw").ToString()
                             mUSUARIO = CLS_USUARIO.GetUsuaurioByIniciales_(usuario)
 
                             Dim INICIALES As String = mUSUARIO.Iniciales
@@ -420,8 +414,7 @@ Public Class CLS_UserPermitions
                             'Por cada opcion permitida al usuario se marca con X la columna de esa opcion en su fila
                             For Each recuperacion_de_Opciones_Insertar In listaSelecciondeOpcionesporPermiso
                                 Dim Recuperando_opciones_seleccionadas_por_usuario_Id_modulo As Integer
-                                Dim ids As Integer = recuperacion_de_Opciones_Insertar.Item1
-                                Recuperando_opciones_seleccionadas_por_usuario_Id_modulo = ids
+                                Recuperando_opciones_seleccionadas_por_usuario_Id_modulo = recuperacion_de_Opciones_Insertar.Item1
 
                                 Dim celleas_insertada As Object = lista_de_celdas_insertadas_numero_de_celda _
                                     .FirstOrDefault(Function(c) c.Item1 = Recuperando_opciones_seleccionadas_por_usuario_Id_modulo)
